@@ -1,0 +1,7 @@
+Imports PocketPC.Intersoft.Database.FileControl
+
+
+Namespace Intersoft.Database.Tablas
+
+
+End Namespace
