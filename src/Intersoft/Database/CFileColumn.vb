@@ -95,7 +95,7 @@ Namespace Intersoft.Database
 
 #Region "Constructores"
 
-		Public Sub New(ByVal Index As Integer, ByVal Posicion As Integer, ByVal Ancho As Integer, ByVal Tipo As DbType, ByVal Obligatorio As Boolean, Optional ByVal Defecto As String = "", Optional ByVal Align As eAlineacion = eAlineacion.Izquierda)
+		Public Sub New(ByVal Index As Integer, ByVal Posicion As Integer, ByVal Ancho As Integer, Optional ByVal Tipo As DbType = DbType.String, Optional ByVal Obligatorio As Boolean = False, Optional ByVal Defecto As String = "", Optional ByVal Align As eAlineacion = eAlineacion.Izquierda)
 			m_Index = Index
 			m_Posicion = Posicion
 			m_Tipo = Tipo

@@ -137,7 +137,7 @@ Public Class CTallasColores
 
             dbTallas = New CTallaColorData()
 
-            cError = dbTallas.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = dbTallas.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
             If cError.IsError Then
                 ' An open failure becomes an exception that leaves the constructor.
@@ -319,7 +319,7 @@ Public Class CTallasColores
             drPrimerArticulo = Nothing
             drArticuloBuscado = Nothing
 
-            cError = m_dbArticulo.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = m_dbArticulo.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
             If cError.IsError Then
                 Return cError
@@ -453,24 +453,24 @@ Public Class CTallasColores
             CDatosConfigData.GetDescripcionSerie(3, ActivadaSerie3)
 
             dbArticulo = New CArticuloData()
-            cError = dbArticulo.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = dbArticulo.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then
                 Return cError
             End If
 
             'Recorremos la tabla de colores para obtener los uniformes
             dbSerie1 = New CTallaColorSerieData(CTallaColorSerieData.eSerie.eSerie1)
-            cError = dbSerie1.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = dbSerie1.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then
                 Return cError
             End If
             dbSerie2 = New CTallaColorSerieData(CTallaColorSerieData.eSerie.eSerie2)
-            cError = dbSerie2.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = dbSerie2.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then
                 Return cError
             End If
             dbSerie3 = New CTallaColorSerieData(CTallaColorSerieData.eSerie.eSerie3)
-            cError = dbSerie3.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = dbSerie3.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then
                 Return cError
             End If

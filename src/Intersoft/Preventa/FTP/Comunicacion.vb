@@ -207,10 +207,10 @@ Public Class Comunicacion
         Dim sNombreFicheroBase As String
         Dim sDirRemoto As String
         Dim sDirLocal As String
-        Dim oDirectory As IO.DirectoryInfo
-        Dim oFiles() As IO.FileInfo
+        Dim oDirectory As System.IO.DirectoryInfo
+        Dim oFiles() As System.IO.FileInfo
         Dim sRuta As String
-        Dim oFile As IO.FileInfo
+        Dim oFile As System.IO.FileInfo
         Dim objCTXFile As CTXFile
         Dim bEsDeEmpresa As Boolean
 
@@ -225,7 +225,7 @@ Public Class Comunicacion
             If bTodos Then
                 If (dir And eTXDirection.e_Exportacion) = eTXDirection.e_Exportacion Then
                     sDirLocal = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VENTA)
-                    oDirectory = New IO.DirectoryInfo(sDirLocal)
+                    oDirectory = New System.IO.DirectoryInfo(sDirLocal)
                     oFiles = oDirectory.GetFiles("*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_VENTA))
                     For Each oFile In oFiles
                         ' Only files that EsFicheroDeEmpresa accepts are listed. The first error
@@ -251,7 +251,7 @@ Public Class Comunicacion
                     Next
 
                     sDirLocal = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_FIRMA)
-                    oDirectory = New IO.DirectoryInfo(sDirLocal)
+                    oDirectory = New System.IO.DirectoryInfo(sDirLocal)
                     oFiles = oDirectory.GetFiles("*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_FIRMA))
                     For Each oFile In oFiles
                         errDesc = CConfigDir.EsFicheroDeEmpresa(oFile.Name, bEsDeEmpresa)
@@ -274,7 +274,7 @@ Public Class Comunicacion
                     ' Remotely it is named with the sales extension plus the agent code.
                     sNombreFichero = CStockData.NombreFichero & "." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_TEMP)
 
-                    If IO.File.Exists(CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP) & sNombreFichero) Then
+                    If System.IO.File.Exists(CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP) & sNombreFichero) Then
                         sNombreFicheroBase = CStockData.NombreFichero & "." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_VENTA)
                         CAgenteData.AddCodigoToFileName(sNombreFicheroBase)
 
@@ -329,7 +329,7 @@ Public Class Comunicacion
                         ' makes GetFiles throw, and the Catch turns that into the returned error.
                         sNombreFichero = CStr(objTX.Value(2)).Trim
                         sDirLocal = CStr(objTX.Value(4)).Trim
-                        oDirectory = New IO.DirectoryInfo(sDirLocal)
+                        oDirectory = New System.IO.DirectoryInfo(sDirLocal)
                         oFiles = oDirectory.GetFiles(sNombreFichero)
                         For Each oFile In oFiles
                             sNombreFicheroBase = oFile.Name
@@ -369,10 +369,10 @@ Public Class Comunicacion
         Dim sCodigoServer As String
         Dim sNombreFicheroBase As String
         Dim sDirRemoto As String
-        Dim oDirectory As IO.DirectoryInfo
-        Dim oFiles() As IO.FileInfo
+        Dim oDirectory As System.IO.DirectoryInfo
+        Dim oFiles() As System.IO.FileInfo
         Dim sRuta As String
-        Dim oFile As IO.FileInfo
+        Dim oFile As System.IO.FileInfo
         Dim objCTXFile As CTXFile
         Const c_Me As String = "Comunicacion::LlenarListaConFicherosBackup()"
 
@@ -383,7 +383,7 @@ Public Class Comunicacion
             sCodigoServer = CStr(objServer.Value(0)).Trim
 
             sDirRemoto = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup)
-            oDirectory = New IO.DirectoryInfo(sDirRemoto)
+            oDirectory = New System.IO.DirectoryInfo(sDirRemoto)
             oFiles = oDirectory.GetFiles("*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_VENTA))
 
             For Each oFile In oFiles
@@ -439,12 +439,12 @@ Public Class Comunicacion
 
             ' Both files are opened in Append mode, so new stock rows are added to the existing
             ' file rather than replacing it.
-            errDesc = objCargaData.AbrirFichero(True, IO.FileMode.Append)
+            errDesc = objCargaData.AbrirFichero(True, System.IO.FileMode.Append)
             If errDesc.IsError Then
                 Return errDesc
             End If
 
-            errDesc = objStockData.AbrirFichero(True, IO.FileMode.Append)
+            errDesc = objStockData.AbrirFichero(True, System.IO.FileMode.Append)
             If errDesc.IsError Then
                 Return errDesc
             End If

@@ -300,7 +300,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
 
             Try
                 ContadorData = New CContadorData
-                Err = ContadorData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                Err = ContadorData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If Err.IsError Then Return Err
 
                 Dim dr As CFileRow
@@ -350,7 +350,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
             Dim ContadorData As CContadorData
             Try
                 ContadorData = New CContadorData
-                Err = ContadorData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                Err = ContadorData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If Err.IsError Then Return Err
 
                 Dim dr As CFileRow

@@ -137,7 +137,7 @@ Public Class CDocImprimirData
 
         Try
 
-            oErr = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            oErr = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If oErr.IsError Then Return oErr
 
             oErr = CrearFileRow(tmpFr)
@@ -176,7 +176,7 @@ Public Class CDocImprimirData
 
         Try
             If bAbrirFichero Then
-                oErr = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                oErr = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If oErr.IsError Then Return oErr
             End If
 
@@ -280,7 +280,7 @@ Public Class CDocImprimirData
         Try
 
             df = New PocketPC.Intersoft.Database.Tablas.Configuracion.CDocImprimirData
-            oErr = df.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            oErr = df.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If oErr.IsError Then Return oErr
             oErr = df.CrearFileRow(tmpFr)
             If oErr.IsError Then Return oErr

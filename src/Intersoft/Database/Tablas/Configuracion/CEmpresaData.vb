@@ -251,7 +251,7 @@ Public Class CEmpresaData
         & "::Inicializado()"
         Try
 
-            error1 = CType(AbrirFichero(True, IO.FileMode.OpenOrCreate), CErrorDesc)
+            error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
             If error1.IsError Then Return error1
             error1 = CType(CrearFileRow(dr), CErrorDesc)
             If error1.IsError Then
@@ -298,7 +298,7 @@ Public Class CEmpresaData
             ' With bAbrirFichero False the caller must already have the file open. The file is
             ' closed here only when this call opened it.
             If bAbrirFichero Then
-                error1 = CType(AbrirFichero(True, IO.FileMode.OpenOrCreate), CErrorDesc)
+                error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
                 If error1.IsError Then Return error1
             End If
             m_BusquedaCodigo.Valor = Codigo

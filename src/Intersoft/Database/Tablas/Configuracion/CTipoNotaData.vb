@@ -205,7 +205,7 @@ Public Class CTipoNotaData
 
         ' A missing file is seeded with the default types. A constructor cannot return an
         ' IErrorDesc, so a seeding failure is raised as an exception carrying the error text.
-        If Not IO.File.Exists(Ruta) Then
+        If Not System.IO.File.Exists(Ruta) Then
             err = Inicializado()
             If err.IsError Then Throw New Exception(err.ToString)
         End If
@@ -223,7 +223,7 @@ Public Class CTipoNotaData
         Try
 
 
-            err = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If err.IsError Then Return err
 
             'Creamos un Registro
@@ -321,7 +321,7 @@ Public Class CTipoNotaData
             ' With bAbrirFichero False, the caller must already have the file open and remains
             ' responsible for closing it.
             If (bAbrirFichero) Then
-                err = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If err.IsError Then Return err
             End If
 
@@ -353,7 +353,7 @@ Public Class CTipoNotaData
             ' Creating the instance seeds the file with the default types if it does not exist
             ' yet.
             oTipoNota = New CTipoNotaData
-            err = oTipoNota.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            err = oTipoNota.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If err.IsError Then Return err
 
             oTipoNota.ObjetoBusquedaDicotomica.Valor = CodTipoNota

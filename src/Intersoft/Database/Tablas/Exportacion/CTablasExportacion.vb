@@ -140,7 +140,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
                 objGastoData = New CGastoData()
 
-                objErrorDesc = objGastoData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                objErrorDesc = objGastoData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
                 If objErrorDesc.IsError() Then Return objErrorDesc
 
@@ -265,7 +265,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
                 objIncidencia = New CIncidenciaData()
 
-                objErrorDesc = objIncidencia.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                objErrorDesc = objIncidencia.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
                 If objErrorDesc.IsError() Then Return objErrorDesc
 
@@ -594,7 +594,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             If bAbrirFichero Then
 
-                objErrorDesc = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                objErrorDesc = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
                 If objErrorDesc.IsError Then
                     ' When the open fails, nothing is searched and drs is left as passed.

@@ -313,7 +313,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
                 tbl = New CCobroData
 
                 ' abrimos el fichero
-                _err = tbl.AbrirFichero(True, IO.FileMode.Append)
+                _err = tbl.AbrirFichero(True, System.IO.FileMode.Append)
 
                 ' Returning inside Try still runs Finally, so the file is disposed on every exit
                 ' path.
@@ -630,7 +630,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
                 dr.Value(CActividadData.CampoIndex.c_STATUS) = FromStatusToString(Status)
                 dr.Value(CActividadData.CampoIndex.c_OBSERVACIONES) = Observaciones
 
-                _err = tbl.AbrirFichero(True, IO.FileMode.Append)
+                _err = tbl.AbrirFichero(True, System.IO.FileMode.Append)
 
                 If _err.IsError Then Return _err
 

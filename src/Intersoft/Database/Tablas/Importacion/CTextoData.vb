@@ -73,7 +73,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             ' Unlike the other tables, the constructor writes the sample file when none exists at
             ' Ruta. This must come after the search object is built, since Inicializado uses it.
             ' Any failure is thrown from the constructor.
-            If Not IO.File.Exists(Me.Ruta) Then
+            If Not System.IO.File.Exists(Me.Ruta) Then
                 ed = Inicializado()
                 If ed.IsError Then Throw New Exception(ed.ToString)
             End If

@@ -82,7 +82,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             Dim strFunctionName As String = "CImpEspecialesData::Inicializado()"
 
             Try
-                lError = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                lError = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If lError.IsError Then
                     Return lError
                 End If
@@ -143,7 +143,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             Dim lError As New CErrorDesc
 
             If bAbrirFichero Then
-                lError = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                lError = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If lError.IsError Then
                     Return lError
                 End If
@@ -341,7 +341,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             Dim strFunctionName As String = "CMensajeData::Inicializado()"
 
             Try
-                lError = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                lError = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If lError.MsgBoxError Then
                     Return lError
                 End If
