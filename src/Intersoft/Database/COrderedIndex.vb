@@ -172,7 +172,7 @@ Public Class COrderedIndex
             strCampoBusqueda = CStr(dr.Value(Me.m_objCampoIndexado.Index)).Trim
             Me.m_BusquedaCodigo.Valor = strCampoBusqueda
 
-            Err = Me.BuscarTodos(m_BusquedaCodigo, drs)
+            Err = Me.m_DBIndex(0).BuscarTodos(m_BusquedaCodigo, drs)
             If Err.IsError Then
                 Return Err
             End If

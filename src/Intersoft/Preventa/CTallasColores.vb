@@ -411,7 +411,7 @@ Public Class CTallasColores
         Dim dbSerie1 As CTallaColorSerieData
         Dim dbSerie2 As CTallaColorSerieData
         Dim dbSerie3 As CTallaColorSerieData
-        Dim cError As CErrorDesc
+        Dim cError As New CErrorDesc
         Dim drColor As CFileRow
         Dim strAux() As String
         Dim Precio As Decimal

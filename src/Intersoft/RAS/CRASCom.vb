@@ -665,8 +665,8 @@ Public Class CRASCom
 
 
     ''' <summary>
-    ''' Returns the raw '/'-separated connection list decoded from a 1025-byte buffer. Unlike the
-    ''' other enumerators, it does not stop at the first NUL.
+    ''' Returns the raw '/'-separated connection list, truncated at the first NUL as the other
+    ''' enumerators.
     ''' </summary>
     Public Shared Function GetConnections(ByRef strConexiones As String) As IErrorDesc
         Dim objError As New CErrorDesc
@@ -675,9 +675,7 @@ Public Class CRASCom
         Try
             Dim baConexiones(1024) As Byte
             Call IntersoftAPI.InterRAS.EnumConnections(baConexiones)
-            ' Trim removes only the digit character '0' from both ends. Any other padding left in
-            ' the decoded buffer stays in the string.
-            strConexiones = System.Text.Encoding.Unicode.GetString(baConexiones, 0, baConexiones.Length).Trim("0"c)
+            strConexiones = FromLPWSTR2String(baConexiones, 1024)
         Catch ex As Exception
             objError.Publish(ex, strModule)
         End Try

@@ -256,6 +256,8 @@ Public Class FTPConnection
             'Iniciamos la recepcion del fichero
             objError = Me.m_objDataConn.ReceiveFileFromSocket(localFile, iFileSize)
             If objError.IsError Then Return objError
+            objError = Me.WaitForTransferEnd("Al recibir un fichero")
+            If objError.IsError Then Return objError
 
             Return objError
         Catch ex As Exception
@@ -327,6 +329,8 @@ Public Class FTPConnection
             If objError.IsError Then Return objError
             'Iniciamos la recepcion de datos y su tratamiento.
             objError = Me.m_objDataConn.ReceiveDirList(CurDir, objItems)
+            If objError.IsError Then Return objError
+            objError = Me.WaitForTransferEnd("Al listar el directorio")
             If objError.IsError Then Return objError
 
             Return objError
@@ -571,11 +575,20 @@ Public Class FTPConnection
                     i = i + 1
                 End If
             Next
+            m_objUltimaResp = objResp
             Return objError
         Catch ex As Exception
             objError.Publish(ex)
             Return objError
         End Try
+    End Function
+    'Espera el fin de transferencia (226/250) si no llegó ya junto al 150
+    Protected m_objUltimaResp() As FTPResponse
+    Protected Function WaitForTransferEnd(ByVal cadError As String) As SocketError
+        For Each objResp As FTPResponse In m_objUltimaResp
+            If objResp.Codigo = "226" Or objResp.Codigo = "250" Then Return New SocketError
+        Next
+        Return Me.WaitForOKResponse(cadError)
     End Function
     Protected Function IsResponseOK(ByVal objResp() As FTPResponse, ByRef objError As FTPResponse) As Boolean
         Try

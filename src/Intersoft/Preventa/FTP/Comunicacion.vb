@@ -499,7 +499,7 @@ Public Class Comunicacion
                             ' For a new stock row, the code and family are filled from the article
                             ' file only when the article exists there.
                             If objFArticulo IsNot Nothing Then
-                                sFamilia = CStr(objFArticulo.Value(2)).Trim
+                                sFamilia = CStr(objFArticulo.Value(1)).Trim
                                 objFRST.Value(0) = sCodigoArticulo
                                 objFRST.Value(1) = sFamilia
                             End If
