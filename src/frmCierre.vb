@@ -207,8 +207,8 @@ Public Class frmCierre
                     oRow.Value(6) = 0D
                     oRow.Value(7) = 0D
                     oRow.Value(11) = 0D
-                    oRow.Value(11) = 0D
-                    oRow.Value(11) = 0D
+                    oRow.Value(12) = 0D
+                    oRow.Value(13) = 0D
                     oRow.Value(14) = 0D
                     oRow.Value(15) = 0D
                     oRow.Value(16) = 0D
@@ -268,10 +268,10 @@ Public Class frmCierre
                 Return oErrorDesc
             End If
 
-            ' The counter is advanced right after reading it, so this unload number is not
+            ' The counter is stored right after reading it, so this unload number is not
             ' handed to another note.
             oErrorDesc = CContadorData.GetValor(CContadorData.CodContador.c_CONTADOR_CARGA, sCodCarga, nContador)
-            oErrorDesc = CContadorData.SetValor(CContadorData.CodContador.c_CONTADOR_CARGA, nContador + 1)
+            oErrorDesc = CContadorData.SetValor(CContadorData.CodContador.c_CONTADOR_CARGA, nContador)
 
             oCargaHead.AbrirFichero(True, FileMode.OpenOrCreate)
 

@@ -13,7 +13,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
         Inherits CFileTable
 
         Private Shared m_Traducciones As Hashtable
-        Private Shared m_RutaCargada As String
+        Private Shared m_DirCargado As String
 
         Public Sub New()
             MyBase.New(CTablasConfiguracion.Dir, "IDI", "CFG", False)
@@ -29,12 +29,12 @@ Namespace Intersoft.Database.Tablas.Configuracion
         ''' </summary>
         Public Shared Function TRANS(ByVal Texto As String) As String
             If CEmpresaData.Empresa Is Nothing Then Return Texto
-            Dim Tabla As New CIdiomaData
-            If Tabla.Ruta <> m_RutaCargada Then
-                m_Traducciones = Tabla.LeerTraducciones()
-                m_RutaCargada = Tabla.Ruta
+            If CTablasConfiguracion.Dir <> m_DirCargado Then
+                Using Tabla As New CIdiomaData
+                    m_Traducciones = Tabla.LeerTraducciones()
+                End Using
+                m_DirCargado = CTablasConfiguracion.Dir
             End If
-            Tabla.Dispose()
             Dim Traduccion As Object = m_Traducciones(Texto)
             If Traduccion Is Nothing Then Return Texto
             Return CStr(Traduccion)
