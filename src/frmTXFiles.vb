@@ -37,6 +37,8 @@ Public Class frmTXFiles
         InitializeComponent()
         InicializarDisposicionControles()
         'Add any initialization after the InitializeComponent() call
+        'Los Invoke de Inicializar y de los hilos necesitan la ventana creada ya, como en el Pocket PC
+        Me.CreateHandle()
         Me.Traducir(Me.cmdCancelar, "Cancelar")
 
         Me.Traducir(Me, "Progreso de la Transferencia")
@@ -925,6 +927,8 @@ DESCOMPRIMIR_FICHERO_ZIPPED:
     End Function
     Private Sub ComandoFinalizado(ByVal objData As Object)
         Dim objError As New CErrorDesc
+        'Los avisos llegan desde los hilos de FTP, RAS y zip: se atienden en el hilo de la pantalla
+        If Me.InvokeRequired Then Me.Invoke(New Action(Of Object)(AddressOf ComandoFinalizado), New Object() {objData}) : Return
 
         Try
             If m_bCancel = True Then
@@ -1300,6 +1304,7 @@ DESCOMPRIMIR_FICHERO_ZIPPED:
         End Try
     End Sub
     Public Sub ProcesarError(ByVal objMessage As IErrorDesc)
+        If Me.InvokeRequired Then Me.Invoke(New Action(Of IErrorDesc)(AddressOf ProcesarError), New Object() {objMessage}) : Return
         m_objError = New CErrorDesc
         m_objError.Publish(objMessage.InnerException, CType(Nothing, NameValueCollection))
 

@@ -42,7 +42,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
             m_Columnas(4) = New CFileColumn(4, 68, 20, DbType.String, False, "", CFileColumn.eAlineacion.Izquierda)
             m_Columnas(5) = New CFileColumn(5, 88, 20, DbType.String, False, "", CFileColumn.eAlineacion.Izquierda)
             m_Columnas(6) = New CFileColumn(6, 108, 1, DbType.String, True, "T", CFileColumn.eAlineacion.Izquierda)
-            m_Columnas(7) = New CFileColumn(7, 109, 6, DbType.Int32, True, "30", CFileColumn.eAlineacion.Derecha)
+            m_Columnas(7) = New CFileColumn(7, 109, 6, DbType.Int32, True, "30000", CFileColumn.eAlineacion.Derecha)
             m_Columnas(8) = New CFileColumn(8, 115, 30, DbType.String, False, "", CFileColumn.eAlineacion.Izquierda)
             For i As Integer = 9 To 12
                 m_Columnas(i) = New CFileColumn(i, 145 + (i - 9) * 10, 10, DbType.String, False, "", CFileColumn.eAlineacion.Izquierda)
