@@ -7,43 +7,14 @@ Imports PocketPC.Intersoft.Preventa
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Preventa.FTP
 
-' Each test loads company 01 (agent 7) whose data root is a fresh temporary folder.
+' Each test loads company 01 (agent 7) whose data root is a fresh temporary folder, with its own CONFIG folder.
 <Collection("Global")>
 Public Class ConfigTests
-    Implements IDisposable
-
-    Private ReadOnly m_Raiz As String = Path.Combine(Path.GetTempPath(), "cfg" & Guid.NewGuid.ToString("N").Substring(0, 8)) & "/"
-    Private ReadOnly m_Empresa As CFileRow = CEmpresaData.Empresa
-    Private ReadOnly m_Agente As CFileRow = CAgenteData.Agente
-    ' The tables seed EMP.CFG and AGE.CFG in the program's folder when missing: removed afterwards.
-    Private ReadOnly m_Sembrados As String() = New String() {"EMP.CFG", "AGE.CFG"}.Select(Function(f) CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_APP) & f).Where(Function(f) Not File.Exists(f)).ToArray
+    Inherits EntornoTablas
 
     Public Sub New()
-        For Each s As String In New String() {"Cfg", "Datos", "Temp", "Venta", "VentaBackup", "Firma"}
-            Directory.CreateDirectory(m_Raiz & s)
-        Next
-        Dim dr As CFileRow
-        Using t As New CEmpresaData
-            t.CrearFileRow(dr)
-        End Using
-        dr(CEmpresaData.CampoIndex.c_CODIGO) = "01"
-        dr(CEmpresaData.CampoIndex.c_DATOS_PATH) = m_Raiz
-        dr(CEmpresaData.CampoIndex.c_DATOS_PATH_CONFIG) = m_Raiz & "Cfg\"
-        CEmpresaData.Empresa = dr
-        Using t As New CAgenteData
-            t.CrearFileRow(dr)
-        End Using
-        dr(0) = "7"
-        CAgenteData.Agente = dr
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CEmpresaData.Empresa = m_Empresa
-        CAgenteData.Agente = m_Agente
-        Directory.Delete(m_Raiz, True)
-        For Each f As String In m_Sembrados
-            File.Delete(f)
-        Next
+        Directory.CreateDirectory(Raiz & "Cfg")
+        CEmpresaData.Empresa(CEmpresaData.CampoIndex.c_DATOS_PATH_CONFIG) = Raiz & "Cfg\"
     End Sub
 
     ' Writes rows (arrays of column values) at the end of a table.
@@ -64,9 +35,9 @@ Public Class ConfigTests
     Public Sub CarpetasYNombresDeEmpresaYAgente()
         Dim b As Boolean
         ' A folder with its own column uses it; one with a blank column, or none, hangs from the root.
-        Assert.Equal(m_Raiz & "Cfg\", CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_CONFIG))
-        Assert.Equal(m_Raiz & "Datos\", CTablasImportacion.Dir)
-        Assert.Equal(m_Raiz & "VentaBackup\", CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup))
+        Assert.Equal(Raiz & "Cfg\", CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_CONFIG))
+        Assert.Equal(Raiz & "Datos\", CTablasImportacion.Dir)
+        Assert.Equal(Raiz & "VentaBackup\", CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup))
         Assert.Equal("ART01", CArticuloData.NombreFichero)
 
         Dim s As String = "NOC01.DES"
@@ -99,7 +70,7 @@ Public Class ConfigTests
 
         Assert.False(Comunicacion.ProcesarCarga(Nothing).IsError)
 
-        Assert.False(File.Exists(m_Raiz & "Datos/CAR01.DAT"))
+        Assert.False(File.Exists(Raiz & "Datos/CAR01.DAT"))
         Using t As New CStockData
             t.BuscarPorCodigo("100", dr, True)
             Assert.Equal("100", CStr(dr(0)).Trim)
@@ -158,7 +129,7 @@ Public Class ConfigTests
         Dim srv As CFileRow
         For Each s As String In New String() {"Venta/NOC01.DES", "Venta/NOC02.DES", "Firma/FIR01.BMP", "Temp/STK01.TMP", _
                                               "VentaBackup/NOC01.DES", "VentaBackup/NOC02.DES"}
-            File.WriteAllText(m_Raiz & s, "x")
+            File.WriteAllText(Raiz & s, "x")
         Next
         Using t As New CServidorFTPData
             t.CrearFileRow(srv)
@@ -172,10 +143,10 @@ Public Class ConfigTests
         Assert.Equal("STK01.TMP", lista.Item(2).FileNameOrigen)
 
         ' Mode C: the files configured for this server and direction.
-        Escribir(New CFileTransferData, New Object() {"001", "I", "ART01.DAT", "ART01.DAT", m_Raiz & "Datos\"}, _
-                                        New Object() {"001", "I", "ART02.DAT", "ART02.DAT", m_Raiz & "Datos\"}, _
-                                        New Object() {"002", "I", "CLI01.DAT", "CLI01.DAT", m_Raiz & "Datos\"}, _
-                                        New Object() {"001", "E", "*.DES", "", m_Raiz & "Venta\"})
+        Escribir(New CFileTransferData, New Object() {"001", "I", "ART01.DAT", "ART01.DAT", Raiz & "Datos\"}, _
+                                        New Object() {"001", "I", "ART02.DAT", "ART02.DAT", Raiz & "Datos\"}, _
+                                        New Object() {"002", "I", "CLI01.DAT", "CLI01.DAT", Raiz & "Datos\"}, _
+                                        New Object() {"001", "E", "*.DES", "", Raiz & "Venta\"})
         Assert.False(CType(Comunicacion.LlenarListaConFicherosTransferencia(lista, False, srv, eTXDirection.e_Sincronizacion), CErrorDesc).IsError)
         Assert.Equal(New String() {"ART01007.DAT|ART01.DAT", "NOC01.DES|NOC01007.DES"}, _
                      lista.Cast(Of CTXFile).Select(Function(f) f.FileNameOrigen & "|" & f.FileNameDestino).ToArray)

@@ -14,34 +14,7 @@ Imports PocketPC.Intersoft.Preventa.FTP
 ''' </summary>
 <Collection("Global")>
 Public Class TransferTests
-    Implements IDisposable
-
-    Private m_Raiz As String
-
-    Public Sub New()
-        m_Raiz = Path.Combine(Path.GetTempPath(), "tx" & Guid.NewGuid().ToString("N")) & "/"
-        For Each d As String In {"Config", "Datos", "Temp", "Venta", "VentaBackup", "Firma", "Imagenes", "Informes", "Varios"}
-            Directory.CreateDirectory(m_Raiz & d)
-        Next
-        Dim dr As CFileRow = Nothing
-        Dim emp As New CEmpresaData
-        emp.CrearFileRow(dr)
-        emp.Dispose()
-        dr(CEmpresaData.CampoIndex.c_CODIGO) = "01"
-        dr(CEmpresaData.CampoIndex.c_DATOS_PATH) = m_Raiz
-        CEmpresaData.Empresa = dr
-        Dim age As New CAgenteData
-        age.CrearFileRow(dr)
-        age.Dispose()
-        dr(CAgenteData.CampoIndex.c_CODIGO) = "7"
-        CAgenteData.Agente = dr
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CEmpresaData.Empresa = Nothing
-        CAgenteData.Agente = Nothing
-        Directory.Delete(m_Raiz, True)
-    End Sub
+    Inherits EntornoTablas
 
     Private Function Servidor(ByVal modo As String, Optional ByVal usuario As String = "anonymous", Optional ByVal ras As String = "") As CFileRow
         Dim dr As CFileRow = Nothing
@@ -54,7 +27,7 @@ Public Class TransferTests
     End Function
 
     Private Sub Escribir(ByVal ruta As String, ByVal ParamArray lineas() As String)
-        File.WriteAllText(m_Raiz & ruta, String.Join(vbCrLf, lineas) & vbCrLf)
+        File.WriteAllText(Raiz & ruta, String.Join(vbCrLf, lineas) & vbCrLf)
     End Sub
 
     ''' <summary>The sales, signature and stock files of an export (stock: 3 records).</summary>
@@ -131,10 +104,10 @@ Public Class TransferTests
             Dim ftp As New FTPPrueba()
             Assert.False(ftp.Connect("anonymous", "x").IsError)
             Assert.False(ftp.SetCurrentDir("upload").IsError)
-            Assert.False(ftp.DownloadFile("A.TXT", m_Raiz & "Temp/A.TXT").IsError)
+            Assert.False(ftp.DownloadFile("A.TXT", Raiz & "Temp/A.TXT").IsError)
             Threading.Thread.Sleep(200)
             Assert.Equal(0, ftp.BytesSinLeer)
-            Assert.Equal(20000001, New FileInfo(m_Raiz & "Temp/A.TXT").Length)
+            Assert.Equal(20000001, New FileInfo(Raiz & "Temp/A.TXT").Length)
             ftp.Dispose()
         End Using
     End Sub
@@ -190,7 +163,7 @@ Public Class TransferTests
         car.AgregarAlFinal(dr)
         car.Dispose()
         Using srv As New FtpServer()
-            File.Move(m_Raiz & "Datos/CAR01.DAT", Path.Combine(srv.Carpeta, "CAR01007.DAT"))
+            File.Move(Raiz & "Datos/CAR01.DAT", Path.Combine(srv.Carpeta, "CAR01007.DAT"))
             File.WriteAllText(Path.Combine(srv.Carpeta, "CLI01007.CFG"), "config")
             File.WriteAllText(Path.Combine(srv.Carpeta, "CLI01008.CFG"), "otro agente")
             File.WriteAllText(Path.Combine(srv.Carpeta, "CLI02007.CFG"), "otra empresa")
@@ -203,12 +176,12 @@ Public Class TransferTests
             Dim r = Transferir(Servidor("T"), eTXDirection.e_Importacion)
             Assert.False(r.Err.IsError, r.Err.ToString())
             Assert.Equal("------ Finalizado ------", r.Info)
-            Assert.Equal("config", File.ReadAllText(m_Raiz & "Config/CLI01.CFG"))
-            Assert.Equal("temporal", File.ReadAllText(m_Raiz & "Temp/AUX01.TMP"))
-            Assert.Equal("proveedores", File.ReadAllText(m_Raiz & "Datos/PRO01.DAT"))
-            Assert.False(File.Exists(m_Raiz & "Temp/DAT01.ZIP"))
-            Assert.False(File.Exists(m_Raiz & "Datos/CAR01.DAT"))
-            Assert.Equal(1, Directory.GetFiles(m_Raiz & "Config").Length)
+            Assert.Equal("config", File.ReadAllText(Raiz & "Config/CLI01.CFG"))
+            Assert.Equal("temporal", File.ReadAllText(Raiz & "Temp/AUX01.TMP"))
+            Assert.Equal("proveedores", File.ReadAllText(Raiz & "Datos/PRO01.DAT"))
+            Assert.False(File.Exists(Raiz & "Temp/DAT01.ZIP"))
+            Assert.False(File.Exists(Raiz & "Datos/CAR01.DAT"))
+            Assert.Equal(1, Directory.GetFiles(Raiz & "Config").Length)
             Assert.False(r.Cierre)
         End Using
         stk = New CStockData
@@ -222,7 +195,7 @@ Public Class TransferTests
         Dim ftr As New CFileTransferData, dr As CFileRow = Nothing
         ftr.AbrirFichero(True, FileMode.OpenOrCreate)
         ftr.CrearFileRow(dr)
-        dr(0) = "001" : dr(1) = "I" : dr(2) = "CLI01.CFG" : dr(3) = "CLI01.CFG" : dr(4) = m_Raiz & "Config/"
+        dr(0) = "001" : dr(1) = "I" : dr(2) = "CLI01.CFG" : dr(3) = "CLI01.CFG" : dr(4) = Raiz & "Config/"
         ftr.AgregarAlFinal(dr)
         ftr.Dispose()
         Using srv As New FtpServer()
@@ -230,7 +203,7 @@ Public Class TransferTests
             File.WriteAllText(Path.Combine(srv.Carpeta, "ART01007.DAT"), "no configurado")
             Dim r = Transferir(Servidor("C"), eTXDirection.e_Importacion)
             Assert.Equal("------ Finalizado ------", r.Info)
-            Assert.Equal("config", File.ReadAllText(m_Raiz & "Config/CLI01.CFG"))
+            Assert.Equal("config", File.ReadAllText(Raiz & "Config/CLI01.CFG"))
             Assert.DoesNotContain(r.Lineas, Function(l) l.StartsWith("ART"))
         End Using
     End Sub
@@ -265,7 +238,7 @@ Public Class TransferTests
             Dim r = Transferir(Servidor("T"), eTXDirection.e_Sincronizacion)
             Assert.Equal("------ Finalizado ------", r.Info)
             Assert.True(File.Exists(Path.Combine(srv.Carpeta, "VEN01007.DES")))
-            Assert.Equal("config", File.ReadAllText(m_Raiz & "Config/CLI01.CFG"))
+            Assert.Equal("config", File.ReadAllText(Raiz & "Config/CLI01.CFG"))
             Assert.True(r.Cierre)
         End Using
     End Sub
