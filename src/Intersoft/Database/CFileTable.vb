@@ -66,11 +66,9 @@ Namespace Intersoft.Database
                 End If
 
                 If bAbrirIndices AndAlso Not m_DBIndex Is Nothing Then
-                    For i As Integer = 1 To m_DBIndex.Length - 1
-                        If Not m_DBIndex(i) Is Nothing Then
-                            Err = m_DBIndex(i).AbrirFichero()
-                            If Err.IsError Then Return Err
-                        End If
+                    For Each objIndice As IFileIndexBase In IndicesSecundarios()
+                        Err = objIndice.AbrirFichero()
+                        If Err.IsError Then Return Err
                     Next
                     m_bIndicesAbiertos = True
                 End If
@@ -86,8 +84,8 @@ Namespace Intersoft.Database
 
             If m_bIndicesAbiertos Then
                 m_bIndicesAbiertos = False
-                For i As Integer = 1 To m_DBIndex.Length - 1
-                    If Not m_DBIndex(i) Is Nothing Then m_DBIndex(i).CerrarFichero()
+                For Each objIndice As IFileIndexBase In IndicesSecundarios()
+                    objIndice.CerrarFichero()
                 Next
             End If
             Err = MyBase.CerrarFichero()
@@ -196,11 +194,9 @@ Namespace Intersoft.Database
                 Err = MyBase.Modificar(dr.Posicion, RowToString(dr))
                 If Err.IsError Then Return Err
                 If m_bIndicesAbiertos AndAlso Not drAntiguo Is Nothing Then
-                    For i As Integer = 1 To m_DBIndex.Length - 1
-                        If Not m_DBIndex(i) Is Nothing Then
-                            Err = m_DBIndex(i).Modificar(drAntiguo, dr)
-                            If Err.IsError Then Return Err
-                        End If
+                    For Each objIndice As IFileIndexBase In IndicesSecundarios()
+                        Err = objIndice.Modificar(drAntiguo, dr)
+                        If Err.IsError Then Return Err
                     Next
                 End If
             Catch ex As Exception
@@ -219,11 +215,9 @@ Namespace Intersoft.Database
                 If Err.IsError Then Return Err
                 dr.SetPosicion(Pos)
                 If m_bIndicesAbiertos Then
-                    For i As Integer = 1 To m_DBIndex.Length - 1
-                        If Not m_DBIndex(i) Is Nothing Then
-                            Err = m_DBIndex(i).Anadir(dr)
-                            If Err.IsError Then Return Err
-                        End If
+                    For Each objIndice As IFileIndexBase In IndicesSecundarios()
+                        Err = objIndice.Anadir(dr)
+                        If Err.IsError Then Return Err
                     Next
                 End If
             Catch ex As Exception
@@ -271,16 +265,26 @@ Namespace Intersoft.Database
             Dim Err As New CErrorDesc
 
             If Not m_bIndicesAbiertos Then Return Err
-            For i As Integer = 1 To m_DBIndex.Length - 1
-                If Not m_DBIndex(i) Is Nothing Then
-                    Err = m_DBIndex(i).Regenerar(True)
-                    If Err.IsError Then Return Err
-                    Err = m_DBIndex(i).AbrirFichero()
-                    If Err.IsError Then Return Err
-                End If
+            For Each objIndice As IFileIndexBase In IndicesSecundarios()
+                Err = objIndice.Regenerar(True)
+                If Err.IsError Then Return Err
+                Err = objIndice.AbrirFichero()
+                If Err.IsError Then Return Err
             Next
 
             Return Err
+        End Function
+
+        ''' <summary>Los índices secundarios de la tabla: los huecos 1 en adelante que existen</summary>
+        Private Function IndicesSecundarios() As System.Collections.Generic.List(Of IFileIndexBase)
+            Dim Lista As New System.Collections.Generic.List(Of IFileIndexBase)
+
+            If m_DBIndex Is Nothing Then Return Lista
+            For i As Integer = 1 To m_DBIndex.Length - 1
+                If Not m_DBIndex(i) Is Nothing Then Lista.Add(m_DBIndex(i))
+            Next
+
+            Return Lista
         End Function
 #End Region
 
