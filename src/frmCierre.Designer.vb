@@ -45,19 +45,19 @@ Partial Class frmCierre
         'rbtnVaciar
         '
         Me.rbtnVaciar.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular)
-        Me.rbtnVaciar.Bounds = New System.Drawing.Rectangle(16, 47, 192, 16)
+        Me.rbtnVaciar.Bounds = New System.Drawing.Rectangle(16, 47, 192, 18)
         Me.rbtnVaciar.Text = "Vaciar el Camion"
         '
         'rbtnMantener
         '
         Me.rbtnMantener.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular)
-        Me.rbtnMantener.Bounds = New System.Drawing.Rectangle(16, 15, 192, 16)
+        Me.rbtnMantener.Bounds = New System.Drawing.Rectangle(16, 15, 208, 18)
         Me.rbtnMantener.Text = "Mantener Stock del camion"
         '
         'Label1
         '
         Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold)
-        Me.Label1.Bounds = New System.Drawing.Rectangle(8, 24, 228, 72)
+        Me.Label1.Bounds = New System.Drawing.Rectangle(8, 16, 228, 88)
         Me.Label1.Text = "Esta opcion borra las ventas del terminal. Verifique que la descarga se ha efectu" & _
         "ado correctamente antes del borrado."
         Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopCenter

@@ -57,7 +57,7 @@ Public Class frmSelServidorFTP
         '
         'lstServidores
         '
-        Me.lstServidores.Bounds = New System.Drawing.Rectangle(8, 24, 224, 232)
+        Me.lstServidores.Bounds = New System.Drawing.Rectangle(8, 24, 224, 200)
         '
         'frmSelServidorFTP
         '

@@ -63,7 +63,7 @@ Public Class frmSelTXFiles
         Me.lvwFicheros.CheckBoxes = True
         Me.lvwFicheros.FullRowSelect = True
         Me.lvwFicheros.View = System.Windows.Forms.View.Details
-        Me.lvwFicheros.Bounds = New System.Drawing.Rectangle(8, 24, 224, 232)
+        Me.lvwFicheros.Bounds = New System.Drawing.Rectangle(8, 24, 224, 200)
         '
         'frmSelTXFiles
         '

@@ -52,7 +52,7 @@ Partial Public Class frmTXFiles
         '
         'cmdCancelar
         '
-        Me.cmdCancelar.Bounds = New System.Drawing.Rectangle(8, 248, 224, 20)
+        Me.cmdCancelar.Bounds = New System.Drawing.Rectangle(8, 248, 224, 22)
         '
         'frmTXFiles
         '

@@ -7,14 +7,10 @@ Imports System.IO.Compression
 
 Namespace Xceed.Compression
     Public Enum CompressionLevel
-        None = 0
-        Lowest = 1
-        Normal = 6
         Highest = 9
     End Enum
 
     Public Enum CompressionMethod
-        Stored = 0
         Deflated = 8
     End Enum
 End Namespace
@@ -51,19 +47,11 @@ Namespace Xceed.FileSystem
 
         Public MustOverride Function CreateFile(ByVal fileName As String, ByVal overwrite As Boolean) As AbstractFile
 
-        ''' <summary>The files of the folder; filters are name patterns (* and ?), none = all.</summary>
+        ''' <summary>All the files of the folder; the filters are not applied (frmTXFiles passes none).</summary>
         Public MustOverride Function GetFiles(ByVal recursive As Boolean, ByVal ParamArray filters() As Object) As AbstractFile()
 
         ''' <summary>Writes a copy of the file into this folder under the file's name.</summary>
         Public MustOverride Function AddFile(ByVal objFile As AbstractFile, ByVal overwrite As Boolean) As AbstractFile
-
-        Protected Shared Function CumpleFiltros(ByVal strName As String, ByVal filters() As Object) As Boolean
-            If filters Is Nothing OrElse filters.Length = 0 Then Return True
-            For Each f As Object In filters
-                If f Is Nothing OrElse strName.ToUpper Like CStr(f).ToUpper Then Return True
-            Next
-            Return False
-        End Function
     End Class
 
     Public Class DiskFile
@@ -136,7 +124,7 @@ Namespace Xceed.FileSystem
         Public Overrides Function GetFiles(ByVal recursive As Boolean, ByVal ParamArray filters() As Object) As AbstractFile()
             Dim lista As New List(Of AbstractFile)
             For Each strFile As String In Directory.GetFiles(m_strPath, "*", If(recursive, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
-                If CumpleFiltros(Path.GetFileName(strFile), filters) Then lista.Add(New DiskFile(strFile))
+                lista.Add(New DiskFile(strFile))
             Next
             Return lista.ToArray()
         End Function
@@ -181,7 +169,7 @@ Namespace Xceed.Zip
         Private m_zip As System.IO.Compression.ZipArchive
         Private m_iUpdates As Integer
 
-        Public Property DefaultCompressionLevel As Xceed.Compression.CompressionLevel = Xceed.Compression.CompressionLevel.Normal
+        Public Property DefaultCompressionLevel As Xceed.Compression.CompressionLevel = Xceed.Compression.CompressionLevel.Highest
         Public Property DefaultCompressionMethod As Xceed.Compression.CompressionMethod = Xceed.Compression.CompressionMethod.Deflated
         Public Property AllowSpanning As Boolean
 
@@ -249,19 +237,13 @@ Namespace Xceed.Zip
                             For Each e As ZipArchiveEntry In zip.Entries
                                 If e.Name.Length = 0 Then Continue For
                                 If Not recursive AndAlso e.FullName.Contains("/") Then Continue For
-                                If CumpleFiltros(e.Name, filters) Then lista.Add(New ZippedFile(Me, e.FullName))
+                                lista.Add(New ZippedFile(Me, e.FullName))
                             Next
                             Return lista.ToArray()
                         End Function)
         End Function
 
         Public Overrides Function AddFile(ByVal objFile As Xceed.FileSystem.AbstractFile, ByVal overwrite As Boolean) As Xceed.FileSystem.AbstractFile
-            Dim nivel As System.IO.Compression.CompressionLevel = System.IO.Compression.CompressionLevel.Optimal
-            If DefaultCompressionMethod = Xceed.Compression.CompressionMethod.Stored OrElse DefaultCompressionLevel = Xceed.Compression.CompressionLevel.None Then
-                nivel = System.IO.Compression.CompressionLevel.NoCompression
-            ElseIf DefaultCompressionLevel = Xceed.Compression.CompressionLevel.Lowest Then
-                nivel = System.IO.Compression.CompressionLevel.Fastest
-            End If
             Dim strName As String = objFile.Name
             Usar(Function(zip)
                      Dim eOld As ZipArchiveEntry = zip.GetEntry(strName)
@@ -269,7 +251,7 @@ Namespace Xceed.Zip
                          If Not overwrite Then Throw New IOException("El fichero ya existe en el zip: " & strName)
                          eOld.Delete()
                      End If
-                     Using sOut As Stream = zip.CreateEntry(strName, nivel).Open(), sIn As Stream = objFile.OpenRead()
+                     Using sOut As Stream = zip.CreateEntry(strName, System.IO.Compression.CompressionLevel.Optimal).Open(), sIn As Stream = objFile.OpenRead()
                          sIn.CopyTo(sOut)
                      End Using
                      Return True

@@ -13,7 +13,6 @@ Namespace Intersoft.Errors
         Implements IErrorDesc
 
         Protected m_Exception As Exception
-        Protected m_Info As Object
 
         Public Sub New()
         End Sub
@@ -31,11 +30,10 @@ Namespace Intersoft.Errors
         End Property
 
         ''' <summary>
-        ''' Registra la excepción y la información adicional (origen o colección de valores)
+        ''' Registra la excepción; la información adicional (origen o colección de valores) no se guarda
         ''' </summary>
         Public Sub Publish(ByVal ex As Exception, Optional ByVal Info As Object = Nothing)
             m_Exception = ex
-            m_Info = Info
         End Sub
 
         ''' <summary>

@@ -71,12 +71,6 @@ Namespace Intersoft.Database.Tablas.Configuracion
         Protected Shared m_ExtensionFichero As String = "CFG"
         Protected Shared m_NombreFichero As String = "AGE"
 
-        Public ReadOnly Property ObjetoBusquedaDicotomica() As CBusquedaCampo
-            Get
-                Return m_BusquedaCodigo
-            End Get
-        End Property
-
         Public Sub New()
             MyBase.New(Directorio, m_NombreFichero, m_ExtensionFichero, False)
             Dim Err As New CErrorDesc
@@ -117,24 +111,6 @@ Namespace Intersoft.Database.Tablas.Configuracion
                 Err.Publish(ex, c_Me)
             Finally
                 Me.CerrarFichero()
-            End Try
-            Return Err
-        End Function
-
-        Public Function BuscarPorCodigo(ByVal Codigo As String, ByRef dr As CFileRow, _
-                                        Optional ByVal bAbrirFichero As Boolean = False) As IErrorDesc
-            Dim Err As New CErrorDesc
-            Try
-                If bAbrirFichero Then
-                    Err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
-                    If Err.IsError Then Return Err
-                End If
-                m_BusquedaCodigo.Valor = Codigo
-                Err = BusquedaDicotomica(m_BusquedaCodigo, dr)
-            Catch ex As Exception
-                Err.Publish(ex, "CAgenteData::BuscarPorCodigo('" & Codigo & "')")
-            Finally
-                If bAbrirFichero Then Me.CerrarFichero()
             End Try
             Return Err
         End Function
