@@ -169,8 +169,9 @@ Namespace Xceed.Zip
         Private m_zip As System.IO.Compression.ZipArchive
         Private m_iUpdates As Integer
 
-        Public Property DefaultCompressionLevel As Xceed.Compression.CompressionLevel = Xceed.Compression.CompressionLevel.Highest
-        Public Property DefaultCompressionMethod As Xceed.Compression.CompressionMethod = Xceed.Compression.CompressionMethod.Deflated
+        ' Settings frmTXFiles makes; AddFile always deflates at the optimal level and never spans.
+        Public Property DefaultCompressionLevel As Xceed.Compression.CompressionLevel
+        Public Property DefaultCompressionMethod As Xceed.Compression.CompressionMethod
         Public Property AllowSpanning As Boolean
 
         Public Sub New(ByVal zipFile As Xceed.FileSystem.AbstractFile)
