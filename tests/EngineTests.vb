@@ -95,6 +95,13 @@ Public Class EngineExportTests
     Inherits EntornoTablas
 
     <Fact>
+    Public Sub SinEmpresaSeDevuelveElError()
+        CEmpresaData.Empresa = Nothing
+        Assert.True(CType(CContadorData.SetValor(CContadorData.CodContador.c_CONTADOR_GASTOS, 1), CErrorDesc).IsError)
+        Assert.True(CIncidenciaData.GuardarIncidencia("1001", "02", "Cerrado").IsError)
+    End Sub
+
+    <Fact>
     Public Sub RegistrosDeExportacionSeAnaden()
         Dim drCobro As CFileRow = Nothing
         Ok(CGastoData.AgregarGasto(12.5D, "01", "Gasolina"))
@@ -151,6 +158,24 @@ Public Class EngineExportTests
             Assert.Equal(3, lineas.Length)
             Assert.Matches("^[0-9]+\s*$", lineas(0))
             Assert.DoesNotContain("Peaje", File.ReadAllText(g.Ruta))
+
+            g.AbrirFichero(True)
+            g.LeerAleatorio(0, dr)
+            Ok(g.Borrar(dr))
+            g.CrearFileRow(dr)
+            dr(CGastoData.CampoIndex.c_NUM_GASTO) = "000"
+            dr(CGastoData.CampoIndex.c_OBSERVACIONES) = "Primero"
+            Dim b As New Busqueda.CBusquedaCampo(g(CGastoData.CampoIndex.c_NUM_GASTO))
+            b.Valor = "000"
+            Ok(g.InsertarOrdenado(dr, b))
+            g.CerrarFichero()
+            g.AbrirFichero(True)
+            Assert.Equal(2, g.NumRegistros)
+            g.LeerAleatorio(0, dr)
+            Assert.Equal("Primero", CStr(dr(CGastoData.CampoIndex.c_OBSERVACIONES)).Trim)
+            g.LeerAleatorio(1, dr)
+            Assert.Equal("Peaje", CStr(dr(CGastoData.CampoIndex.c_OBSERVACIONES)).Trim)
+            g.CerrarFichero()
         Finally
             CGlobalData.EncriptarExportacion = False
         End Try
@@ -189,6 +214,14 @@ Public Class EngineImportTests
         Ok(a.BuscarPorFamilias("F2", drs))
         Assert.Equal(0, drs.Count)
         a.CerrarFichero()
+
+        Dim fam As COrderedIndex = CType(a.Index(1), COrderedIndex)
+        Ok(fam.AbrirFichero())
+        fam.ObjetoBusquedaDicotomica.Valor = "F1"
+        dr = Nothing
+        Ok(fam.BuscarPrimero(fam.ObjetoBusquedaDicotomica, dr))
+        fam.CerrarFichero()
+        Assert.Equal("AB1", CStr(dr(0)).Trim)
     End Sub
 
     <Fact>
@@ -236,6 +269,14 @@ Public Class EngineImportTests
         Assert.Equal(1.5D, CDec(dr(3)))
         p.CerrarFichero()
 
+        Importar("COD01.DAT", 36, New Object() {17, "A", 35, "1"}, New Object() {17, "B", 35, "2"})
+        Dim c As New CCod2ArticuloData
+        c.AbrirFichero(True)
+        Ok(c.BuscarPorCodigo("A", dr))
+        Ok(c.BuscarPorCodigo("B", dr))
+        Assert.Equal("2", CStr(dr(1)).Trim)
+        c.CerrarFichero()
+
         Importar("RUT01.DAT", 14, New Object() {2, "1", 3, "A", 13, "3"}, New Object() {2, "1", 3, "B", 13, "1"}, New Object() {2, "1", 3, "C", 13, "2"}, New Object() {2, "2", 3, "A", 13, "4"})
         Dim r As New CRutaData
         r.AbrirFichero(True)
@@ -244,6 +285,40 @@ Public Class EngineImportTests
         r.BuscarExtremoDeRuta("1", dr, False)
         Assert.Equal("2", CStr(dr(2)).Trim)
         r.CerrarFichero()
+    End Sub
+
+    <Fact>
+    Public Sub FicherosIgualesEnOtraCultura()
+        Dim hilo As System.Threading.Thread = System.Threading.Thread.CurrentThread
+        Dim cultura As System.Globalization.CultureInfo = hilo.CurrentCulture, idioma As System.Globalization.CultureInfo = hilo.CurrentUICulture
+        Dim dr As CFileRow = Nothing, drs As CFileRows = Nothing
+        Try
+            ' German numbers and dates with an English interface, then all Thai (Buddhist calendar)
+            hilo.CurrentCulture = New System.Globalization.CultureInfo("de-DE")
+            hilo.CurrentUICulture = New System.Globalization.CultureInfo("en-US")
+            Ok(CGastoData.AgregarGasto(12.5D, "01", "Gasolina"))
+            Dim g As New CGastoData
+            g.AbrirFichero(True)
+            Ok(g.LeerAleatorio(0, dr))
+            g.CerrarFichero()
+            Assert.Equal(12.5D, CDec(dr(CGastoData.CampoIndex.c_IMPORTE)))
+            Assert.Contains("    12.5", File.ReadAllText(g.Ruta))
+
+            Importar("PRE01.DAT", 53, New Object() {0, "1", 10, "5", 28, "7", 31, "1.5"})
+            Dim p As New CPrecioEspecialData
+            p.AbrirFichero(True)
+            Ok(p.BuscarPorCodigo(1, "5", "7", dr))
+            p.CerrarFichero()
+            Assert.Equal(1.5D, CDec(dr(3)))
+            hilo.CurrentCulture = New System.Globalization.CultureInfo("th-TH")
+            hilo.CurrentUICulture = hilo.CurrentCulture
+            Importar("PEN01.DAT", 57, New Object() {9, "1", 10, "2021/05/02", 20, "N1"})
+            Ok(New CPendienteCobroData().BuscarPorCodigo("1", drs, True))
+            Assert.Equal(#5/2/2021#, CDate(drs.Item(0)(1)))
+        Finally
+            hilo.CurrentCulture = cultura
+            hilo.CurrentUICulture = idioma
+        End Try
     End Sub
 
     <Fact>

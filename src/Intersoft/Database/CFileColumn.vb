@@ -15,6 +15,9 @@ Namespace Intersoft.Database
 		Protected m_Default As String
 		Protected m_Obligatorio As Boolean
 		Protected m_Align As eAlineacion
+		' The files' culture: English month names, "/" in dates and "." as the decimal point,
+		' whatever the machine's culture.
+		Private Shared ReadOnly m_Cultura As CultureInfo = CultureInfo.GetCultureInfo("en-US")
 
 		Public Enum eAlineacion
 			Izquierda
@@ -160,10 +163,9 @@ Namespace Intersoft.Database
 				Throw New Exception("Se debe especificar un valor para la columna: '" & CStr(m_Index) & "'")
 			End If
 
-			' Values already longer than the column pass through, so the output can exceed
-			' m_Ancho.
+			' Values longer than the column are cut to its width, as the record stores them.
 			If strResult.Length <> m_Ancho Then
-				strResult = Alinear(strResult)
+				strResult = Alinear(strResult).Substring(0, m_Ancho)
 			End If
 
 			Return strResult
@@ -229,14 +231,13 @@ Namespace Intersoft.Database
 		Public Shared Function FechaToString(ByVal Fecha As DateTime, ByVal Ancho As Integer) As String
 			Select Case Ancho
 				Case 10
-					' "/" in a custom format is replaced by the current culture's date separator.
-					' For example, 29 May 2001 15:22 at width 16 gives "2001/05/29 15:22" under a
-					' culture using "/".
-					Return Fecha.ToString("yyyy/MM/dd")
+					' "/" in a custom format is the culture's date separator, so the files' culture
+					' is passed. For example, 29 May 2001 15:22 at width 16 gives "2001/05/29 15:22".
+					Return Fecha.ToString("yyyy/MM/dd", m_Cultura)
 				Case 16
-					Return Fecha.ToString("yyyy/MM/dd HH:mm")
+					Return Fecha.ToString("yyyy/MM/dd HH:mm", m_Cultura)
 				Case 19
-					Return Fecha.ToString("yyyy/MM/dd HH:mm:ss")
+					Return Fecha.ToString("yyyy/MM/dd HH:mm:ss", m_Cultura)
 				Case 11, 13, 14, 15, 17, 18
 					Throw New Exception("El ancho de la columna de Fecha/Hora tiene un valor no soportado: " & CStr(Ancho))
 				Case Else
@@ -245,13 +246,12 @@ Namespace Intersoft.Database
 		End Function
 
 		Public Shared Function DecimalToString(ByVal Val As Decimal) As String
-			' The separator comes from CurrentUICulture, while ToString and Convert use
-			' CurrentCulture. The two must agree for the Replace to take effect. CChar keeps only
-			' the first character.
-			Dim chrSeparador As Char = CChar(CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator)
+			' The separator and ToString both come from the files' culture, whose decimal point is
+			' ".". CChar keeps only the first character.
+			Dim chrSeparador As Char = CChar(m_Cultura.NumberFormat.CurrencyDecimalSeparator)
 
 			If chrSeparador = "." Then
-				Return Val.ToString()
+				Return Val.ToString(m_Cultura)
 			Else
 				' For example, with "," as separator, "1234,5" is written as "1234.5".
 				Return Val.ToString().Replace(chrSeparador, ".")
@@ -266,7 +266,7 @@ Namespace Intersoft.Database
 		''' Expects year at 0-3, month at 5-6, day at 8-9, hour at 11-12, minutes at 14-15 and
 		''' seconds at 17-18; the separators are not checked. The value is rebuilt as "dd-Mon-yyyy
 		''' hh:mm[:ss]", so "2001/05/29 15:22" becomes "29-May-2001 15:22", which Convert.ToDateTime
-		''' parses under the current culture.
+		''' parses under the files' culture.
 		''' </summary>
 		Public Shared Function StringToFecha(ByVal val As String, ByVal bConHora As Boolean) As DateTime
 			' The month is read before any length check, so strings shorter than 7 characters
@@ -288,15 +288,15 @@ Namespace Intersoft.Database
 				strFecha = val.Substring(8, 2) & "-" & MonthName(iMes) & "-" & val.Substring(0, 4)
 			End If
 
-			Return Convert.ToDateTime(strFecha)
+			Return Convert.ToDateTime(strFecha, m_Cultura)
 		End Function
 
 		Public Shared Function MonthName(ByVal Month As Integer) As String
 			Dim strMes As String = Nothing
-			Dim strIdioma As String = CultureInfo.CurrentUICulture.TwoLetterISOLanguageName
+			Dim strIdioma As String = m_Cultura.TwoLetterISOLanguageName
 
-			' Only English and Spanish UI languages are accepted, and any other language throws. A
-			' month outside 1 to 12 returns Nothing.
+			' The names are those of the files' culture, English; only English and Spanish are
+			' accepted, and any other language throws. A month outside 1 to 12 returns Nothing.
 			If strIdioma = "en" Or strIdioma = "es" Then
 				Select Case Month
 					Case 1
@@ -360,10 +360,10 @@ Namespace Intersoft.Database
 		End Function
 
 		Public Shared Function StringToDecimal(ByVal Val As String) As Decimal
-			Dim chrSeparador As Char = CChar(CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator)
+			Dim chrSeparador As Char = CChar(m_Cultura.NumberFormat.CurrencyDecimalSeparator)
 
 			If chrSeparador = "." Then
-				Return Convert.ToDecimal(Val)
+				Return Convert.ToDecimal(Val, m_Cultura)
 			Else
 				' This is the reverse of DecimalToString: with "," as separator, "1234.5" becomes
 				' "1234,5" before conversion.

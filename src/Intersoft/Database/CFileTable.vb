@@ -55,16 +55,6 @@ Namespace Intersoft.Database
                 Err = MyBase.AbrirFichero(ModoApertura)
                 If Err.IsError Then Return Err
 
-                If m_bEncrypt Then
-                    ' El registro físico 0 es la firma: se graba al crear el fichero y no cuenta
-                    ' como registro de datos.
-                    If m_FileStream.Length = 0 Then
-                        Err = MyBase.Modificar(-1, "")
-                        If Err.IsError Then Return Err
-                    End If
-                    m_NumRegs = CInt(m_FileStream.Length \ TamanoReg) - 1
-                End If
-
                 If bAbrirIndices AndAlso Not m_DBIndex Is Nothing Then
                     For Each objIndice As IFileIndexBase In IndicesSecundarios()
                         Err = objIndice.AbrirFichero()

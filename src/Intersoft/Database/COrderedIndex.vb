@@ -255,7 +255,7 @@ Public Class COrderedIndex
 
 
         Try
-            FicheroConAnterioridadAbierto = EstaAbierto
+            FicheroConAnterioridadAbierto = m_objFileDatos.EstaAbierto
             If Not FicheroConAnterioridadAbierto Then
                 Err = m_objFileDatos.AbrirFichero(False, System.IO.FileMode.OpenOrCreate)
                 If Err.IsError Then
@@ -356,7 +356,8 @@ Public Class COrderedIndex
         Dim drs As CFileRows
         Dim dr As CFileRow
         Dim drReg As CFileRow
-        Dim FicheroConAnterioridadAbierto As Boolean
+        ' Until it is checked below, the data file is not this call's to close.
+        Dim FicheroConAnterioridadAbierto As Boolean = True
 
         Dim Err As New CErrorDesc
         Try

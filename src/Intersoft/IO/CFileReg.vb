@@ -259,7 +259,10 @@ Namespace Intersoft.IO
                 If m_encod Is Nothing Then m_encod = New Text.FileEncoding
                 m_FileStream = New FileStream(Ruta, ModoApertura, FileAccess.ReadWrite, FileShare.Read)
                 objError = ActualizarNumRegistros()
-                If objError.IsError Then Return objError
+                If objError.IsError Then
+                    CerrarFichero()
+                    Return objError
+                End If
             Catch ex As Exception
                 m_FileStream = Nothing
                 objError.Publish(ex, cstrErrSource)
@@ -337,6 +340,7 @@ Namespace Intersoft.IO
                 If (eTipo And eFechaFile.eFechaCreacion) = eFechaFile.eFechaCreacion Then
 
                     lFechaCreacion = dtFecha.ToFileTime
+                    FechaCreacion = dtFecha
                     lFechaAcceso = FechaAcceso.ToFileTime
                     lFechaEscritura = FechaEscritura.ToFileTime
 
@@ -350,6 +354,7 @@ Namespace Intersoft.IO
 
                     lFechaCreacion = FechaCreacion.ToFileTime
                     lFechaAcceso = dtFecha.ToFileTime
+                    FechaAcceso = dtFecha
                     lFechaEscritura = FechaEscritura.ToFileTime
 
                     _handle = New IntPtr(Handle)
@@ -391,6 +396,8 @@ Namespace Intersoft.IO
 
             Try
                 m_NumRegs = CInt(m_FileStream.Length / TamanoReg)
+                ' The first row of an encrypted file is its signature, not a record.
+                If m_bEncrypt AndAlso m_NumRegs > 0 Then m_NumRegs -= 1
             Catch ex As Exception
                 objError.Publish(ex, cstrErrSource)
             End Try
@@ -428,7 +435,8 @@ Namespace Intersoft.IO
                 Pos = m_FileStream.Seek(0, SeekOrigin.Current)
                 Pos = CInt(Pos / TamanoReg)
 
-                If m_bEncrypt Then Pos -= 1
+                ' An empty encrypted file gets its signature row with the first record.
+                If m_bEncrypt AndAlso Pos > 0 Then Pos -= 1
                 objError = GrabarRegistro(Pos, Texto)
                 If objError.IsError Then Return objError
 
@@ -457,6 +465,8 @@ Namespace Intersoft.IO
             Dim objError As New CErrorDesc
             Const cstrErrSource As String = "CFileReg::Insertar()"
             Dim IniBuffer As Integer, Cantidad As Integer
+            ' The signature row of an encrypted file comes before the records.
+            Dim Firma As Integer = If(m_bEncrypt, 1, 0)
 
             If objError.NotAssert(Not (m_FileStream Is Nothing), "(m_fileStream is Nothing) = False", cstrErrSource) Then Return objError
             If objError.NotAssert(m_TamanoReg > 0, "m_TamanoReg > 0", cstrErrSource) Then Return objError
@@ -478,9 +488,9 @@ Namespace Intersoft.IO
 
                 Dim buf(Cantidad * TamanoReg) As Byte
                 While IniBuffer >= PosRegistro
-                    m_FileStream.Seek(IniBuffer * TamanoReg, SeekOrigin.Begin)
+                    m_FileStream.Seek((IniBuffer + Firma) * TamanoReg, SeekOrigin.Begin)
                     m_FileStream.Read(buf, 0, Cantidad * TamanoReg)
-                    m_FileStream.Seek((IniBuffer + 1) * TamanoReg, SeekOrigin.Begin)
+                    m_FileStream.Seek((IniBuffer + Firma + 1) * TamanoReg, SeekOrigin.Begin)
                     m_FileStream.Write(buf, 0, Cantidad * TamanoReg)
 
                     If IniBuffer = PosRegistro Then Exit While
@@ -595,9 +605,11 @@ Namespace Intersoft.IO
 
                 If m_bEncrypt Then
                     PosRegistro += 1
+                    cRegs = 1
                 End If
 
-                cRegs = m_NumRegs - 1
+                ' The last row of the file, counting the signature row of an encrypted one.
+                cRegs += m_NumRegs - 1
 
                 cantidad = CInt(c_FILE_BLOCK / TamanoReg)
                 i = PosRegistro
@@ -619,7 +631,7 @@ Namespace Intersoft.IO
                 Loop
 
                 m_FileStream.Seek(0, SeekOrigin.Begin)
-                m_FileStream.SetLength((m_NumRegs - 1) * TamanoReg)
+                m_FileStream.SetLength(cRegs * TamanoReg)
                 m_FileStream.Flush()
 
                 m_NumRegs -= 1
@@ -759,7 +771,7 @@ Namespace Intersoft.IO
                         End If
                     Next
                 Else
-                    For i = (Ini) To 0 Step -1
+                    For i = Math.Min(Ini, m_NumRegs - 1) To 0 Step -1
                         objError = LeerRegistro(i, Buffer)
                         If objError.IsError Then Return objError
                         If objBusqueda.Comparar(Buffer) = 0 Then
@@ -978,7 +990,7 @@ Namespace Intersoft.IO
                     sNumeroSerie = sNumeroSerie.PadRight(10, " ")
                 End If
 
-                registro &= sNumeroSerie & Date.Now.ToString("yyyy/MM/dd HH:mm:ss")
+                registro &= sNumeroSerie & Database.CFileColumn.FechaToString(Date.Now, 19)
 
                 posReg = 0
                 tamReg = TamanoReg

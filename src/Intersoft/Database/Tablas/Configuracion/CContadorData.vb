@@ -382,7 +382,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
             Catch Ex As Exception
                 Err.Publish(Ex, Met)
             End Try
-            ContadorData.CerrarFichero()
+            If Not ContadorData Is Nothing Then ContadorData.CerrarFichero()
             Return Err
         End Function
 

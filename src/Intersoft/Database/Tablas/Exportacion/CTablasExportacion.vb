@@ -240,7 +240,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
             ' characters per record.
             m_Columnas(0) = New CFileColumn(0, 0, 10, DbType.String, True, "", CFileColumn.eAlineacion.Derecha)
             m_Columnas(1) = New CFileColumn(1, 10, 2, DbType.String, False, "", CFileColumn.eAlineacion.Derecha)
-            m_Columnas(2) = New CFileColumn(2, 12, 16, DbType.DateTime, True, "1000/01/01 00:00:00")
+            m_Columnas(2) = New CFileColumn(2, 12, 16, DbType.DateTime, True, "1000/01/01 00:00")
             m_Columnas(3) = New CFileColumn(3, 28, 60, DbType.String, False, "")
 
             TamanoRegistro(m_TamanoReg)
@@ -298,8 +298,8 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             Finally
 
-                ' Runs after every Return inside the Try as well.
-                objIncidencia.CerrarFichero()
+                ' Runs after every Return inside the Try as well, and after a failed constructor.
+                If Not objIncidencia Is Nothing Then objIncidencia.CerrarFichero()
 
             End Try
 

@@ -96,9 +96,8 @@ Namespace Intersoft.Database.Tablas.Importacion
             m_BusquedaCodigo.Valor = Codigo
             Ret = m_DBIndex(0).BuscarPrimero(m_BusquedaCodigo, dr)
 
-            ' Runs whatever bAbrirFichero is. A caller that opened the file itself finds it closed
-            ' after this call.
-            CerrarFichero()
+            ' Only a file opened here is closed; a caller that opened it keeps it open.
+            If bAbrirFichero Then CerrarFichero()
             BuscarPorCodigo = Ret
         End Function
     End Class

@@ -175,6 +175,7 @@ Namespace Intersoft.Database.Tablas.Importacion
                         rw(CampoIndex.c_DESCRIPCION) = "XL"
                         m_BusquedaCodigo.Valor = rw(CampoIndex.c_CODIGO)
                         ed = InsertarOrdenado(rw, m_BusquedaCodigo, False)
+                        rw(CampoIndex.c_CODIGO) = "0006"
                         rw(CampoIndex.c_DESCRIPCION) = "XXL"
                         m_BusquedaCodigo.Valor = rw(CampoIndex.c_CODIGO)
                         ed = InsertarOrdenado(rw, m_BusquedaCodigo, False)
