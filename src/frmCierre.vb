@@ -148,7 +148,7 @@ Public Class frmCierre
             Return oErrorDesc
 
         End Try
-
+        Return oErrorDesc
     End Function
 
     Private Function ActualizarStock() As IErrorDesc
@@ -271,6 +271,7 @@ Public Class frmCierre
             ' The counter is stored right after reading it, so this unload number is not
             ' handed to another note.
             oErrorDesc = CContadorData.GetValor(CContadorData.CodContador.c_CONTADOR_CARGA, sCodCarga, nContador)
+            If oErrorDesc.IsError Then Return oErrorDesc
             oErrorDesc = CContadorData.SetValor(CContadorData.CodContador.c_CONTADOR_CARGA, nContador)
 
             oCargaHead.AbrirFichero(True, FileMode.OpenOrCreate)
@@ -365,8 +366,10 @@ Public Class frmCierre
         CWaitCursor.ShowWaitCursor(True)
         ' Sales files are moved to the backup folder before the stock is touched, so the
         ' backup happens whichever stock option is chosen.
-        CopiarVentas()
-        If rbtnMantener.Checked Then
+        oErrorDesc = CopiarVentas()
+        If oErrorDesc.IsError Then
+            ' The move failed: the stock is left as it is and the closing is not concluded.
+        ElseIf rbtnMantener.Checked Then
             oErrorDesc = ActualizarStock()
         Else
             oErrorDesc = BorrarStock()

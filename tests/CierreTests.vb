@@ -138,6 +138,24 @@ Public Class CierreTests
     End Sub
 
     <Fact>
+    Public Sub AFailedBackupStopsTheClosing()
+        Dim raiz As String = Entorno.Preparar(True)
+        Try
+            Escribir()
+            ' A folder where the sales file goes in the backup: the move fails.
+            File.Delete(Dir(CConfigDir.eCodDir.c_DIR_VentaBackup) & "VEN01.DES")
+            Directory.CreateDirectory(Dir(CConfigDir.eCodDir.c_DIR_VentaBackup) & "VEN01.DES")
+            Dim r As List(Of String) = Borrar(True, DialogResult.Yes)
+            Assert.Equal("c_ES_CANCEL", r.Last())
+            Assert.Contains(r, Function(t) t.Contains("Proceso NO concluido"))
+            Assert.True(File.Exists(New CStockData().Ruta))
+            Assert.Empty(Filas(New Tablas.Exportacion.CCargaCabeceraData))
+        Finally
+            Entorno.Limpiar(raiz)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NoAtTheConfirmationDeletesNothing()
         Dim raiz As String = Entorno.Preparar(True)
         Try
