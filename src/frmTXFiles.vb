@@ -397,7 +397,7 @@ Public Class frmTXFiles
 
                                 ElseIf strExtension = CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_VENTA) Then
                                     'No se coge el fichero de venta, ya que es el mismo que se mande, para evitar estas cosas.
-                                    GoTo DESCOMPRIMIR_FICHERO_ZIPPED
+                                    GoTo SIGUIENTE_FICHERO_ZIPPED
 
                                 ElseIf strExtension = CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_ZIP) Then
                                     strPathDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP)
@@ -409,16 +409,18 @@ Public Class frmTXFiles
                                 Else
                                     If CConfigExtension.IsIndex(m_objZippedFile.Name) = True Then
                                         strPathDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP)
-                                    End If
-                                    If CConfigExtension.IsFoto(m_objZippedFile.Name) = True Then
+                                    ElseIf CConfigExtension.IsFoto(m_objZippedFile.Name) = True Then
                                         iPuntoFoto = m_objZippedFile.Name.LastIndexOf(".")
                                         strNombreFichero = m_objZippedFile.Name.Substring(0, iPuntoFoto - 3) & m_objZippedFile.Name.Substring(iPuntoFoto)
                                         strPathDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES)
+                                    Else
+                                        'Sin carpeta para su extension no se coge.
+                                        GoTo SIGUIENTE_FICHERO_ZIPPED
                                     End If
 
                                 End If
-DESCOMPRIMIR_FICHERO_ZIPPED:
                                 DescomprimirFichero(strPathDest, strNombreFichero)
+SIGUIENTE_FICHERO_ZIPPED:
                             End If
                         End If
                     End If
@@ -812,7 +814,6 @@ DESCOMPRIMIR_FICHERO_ZIPPED:
                             If dir = eTXDirection.e_Exportacion Then
                                 objItem.ImageIndex = 1
                             End If
-                            objItem.ImageIndex = 1
 
                         Case eTipoIcono.eUpdFile
                             objItem.ImageIndex = 3

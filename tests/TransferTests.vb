@@ -172,6 +172,9 @@ Public Class TransferTests
                 Using w As New StreamWriter(zip.CreateEntry("PRO01007.DAT").Open())
                     w.Write("proveedores")
                 End Using
+                Using w As New StreamWriter(zip.CreateEntry("VEN01007.DES").Open()) ' sales: not taken
+                    w.Write("ventas")
+                End Using
             End Using
             Dim r = Transferir(Servidor("T"), eTXDirection.e_Importacion)
             Assert.False(r.Err.IsError, r.Err.ToString())
@@ -179,6 +182,7 @@ Public Class TransferTests
             Assert.Equal("config", File.ReadAllText(Raiz & "Config/CLI01.CFG"))
             Assert.Equal("temporal", File.ReadAllText(Raiz & "Temp/AUX01.TMP"))
             Assert.Equal("proveedores", File.ReadAllText(Raiz & "Datos/PRO01.DAT"))
+            Assert.False(File.Exists(Raiz & "Datos/VEN01.DES"))
             Assert.False(File.Exists(Raiz & "Temp/DAT01.ZIP"))
             Assert.False(File.Exists(Raiz & "Datos/CAR01.DAT"))
             Assert.Equal(1, Directory.GetFiles(Raiz & "Config").Length)
