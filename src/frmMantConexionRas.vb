@@ -161,8 +161,9 @@ Public Class frmMantConexionRas
 
             oItem = CType(Me.cmbConexionesRAS.SelectedItem, Intersoft.Controls.CListItem)
             ' The "no connection" item carries an empty value, so choosing it stores an empty RAS
-            ' connection name.
-            Me.m_drServidor.Value(Intersoft.Database.Tablas.Configuracion.CServidorFTPData.eFields.ConexionRAS) = CStr(oItem.m_ItemData).Trim
+            ' connection name. With nothing chosen (a stored name no longer on the device) the
+            ' stored name is kept.
+            If oItem IsNot Nothing Then Me.m_drServidor.Value(Intersoft.Database.Tablas.Configuracion.CServidorFTPData.eFields.ConexionRAS) = CStr(oItem.m_ItemData).Trim
             oTable = New Intersoft.Database.Tablas.Configuracion.CServidorFTPData
             ' OpenOrCreate creates the configuration file if it does not exist yet.
             oError = oTable.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
