@@ -66,7 +66,8 @@ Public Class ConfigTests
         End Using
         Escribir(New CCargaData, New Object() {"100", "A", 4D, 1D, 0D}, _
                                  New Object() {"200", "E", 2D, 0D, 0D}, _
-                                 New Object() {"200", "A", 3D, 0D, 0D})
+                                 New Object() {"200", "A", 3D, 0D, 0D}, _
+                                 New Object() {"300", "A", 6D, 0D, 0D})
 
         Assert.False(Comunicacion.ProcesarCarga(Nothing).IsError)
 
@@ -78,6 +79,10 @@ Public Class ConfigTests
             Assert.Equal(New Decimal() {0D, 0D, 0D, 4D, 1D, 0D}, New Decimal() {dr(2), dr(3), dr(4), dr(5), dr(6), dr(7)})
             t.BuscarPorCodigo("200", dr, True)
             Assert.Equal(New Decimal() {0D, 5D}, New Decimal() {dr(2), dr(5)})
+            ' An article in neither the stock nor the article file keeps its code, so it is found.
+            t.BuscarPorCodigo("300", dr, True)
+            Assert.NotNull(dr)
+            Assert.Equal(6D, CDec(dr(5)))
         End Using
     End Sub
 
@@ -120,6 +125,40 @@ Public Class ConfigTests
         ' The same model again keeps the lists.
         Assert.False(tc.CargarSeries("CAMISA000000020010", drPrimero, Nothing, n).IsError)
         Assert.Equal(2, tc.Serie1.Count)
+
+        ' A failure returns an error: a missing first row, or a series file another holds open;
+        ' the model is read again once the file is free.
+        Assert.True(tc.CargarSeries("CAMISA000000010010", Nothing, Nothing, n).IsError)
+        Assert.False(CType(tc.BuscarArticulo("PANTALON0000010010", drPrimero, drBuscado, n, troceo), CErrorDesc).IsError)
+        Using abierto As New CTallaColorSerieData(CTallaColorSerieData.eSerie.eSerie3)
+            abierto.AbrirFichero(True, FileMode.OpenOrCreate)
+            Assert.True(tc.CargarSeries("PANTALON0000010010", drPrimero, Nothing, n).IsError)
+        End Using
+        Assert.False(tc.CargarSeries("PANTALON0000010010", drPrimero, Nothing, n).IsError)
+        Assert.Equal(1, tc.Serie1.Count)
+        CTallasColores.LiberarTallasColores()
+    End Sub
+
+    <Fact>
+    Public Sub TallasColoresOtroModeloEmpiezaSusListas()
+        Dim drPrimero, drBuscado As CFileRow
+        Dim n As Integer
+        Dim troceo() As String
+        Escribir(New CDatosConfigData, New Object() {"S", "S", "N", "N"})
+        Escribir(New CTallaColorData, New Object() {"Modelo", 0, 6, ""}, New Object() {"Color", 6, 4, "0000"}, _
+                                      New Object() {"Talla", 10, 4, "0000"}, New Object() {"Largo", 14, 4, "0000"})
+        Escribir(New CArticuloData, New Object() {"CAMISA000100100100", "", "", 10D}, New Object() {"CAMISA000200200100", "", "", 10D}, _
+                                    New Object() {"FALDAS000200100100", "", "", 20D}, New Object() {"FALDAS000200100200", "", "", 20D})
+        Assert.False(CType(CTallasColores.CargarTallasColores(), CErrorDesc).IsError)
+        Dim tc As CTallasColores = CTallasColores.GlobalTallasColores
+        For Each codigo As String In New String() {"CAMISA000100100100", "FALDAS000200100100"}
+            Assert.False(CType(tc.BuscarArticulo(codigo, drPrimero, drBuscado, n, troceo), CErrorDesc).IsError)
+            Assert.False(tc.CargarSeries(codigo, drPrimero, drBuscado, n).IsError)
+        Next
+        ' The second model's one size (colour 0002, two lengths) is listed once, and its colours
+        ' have the same sizes although the first model's did not.
+        Assert.Equal(New String() {"0010"}, tc.Serie2.Cast(Of SerieItem).Select(Function(x) x.Codigo).ToArray)
+        Assert.True(tc.Serie2.SeriesIguales)
         CTallasColores.LiberarTallasColores()
     End Sub
 

@@ -598,6 +598,8 @@ Public Class CTallasColores
             cError.Publish(ex, Nothing)
             Return cError
         Finally
+            ' After a failure no model counts as loaded, so the next call reads the lists again.
+            If cError.IsError Then m_Modelo = Nothing
             ' Runs on the early returns too, so all four files are released.
             If Not (dbArticulo Is Nothing) Then
                 dbArticulo.Dispose()

@@ -156,9 +156,10 @@ Public Class SerieItemLista
 
         i = List.Add(obj)
 
-        ' A new parent value starts a new group at this index. Visual Basic treats Nothing and ""
-        ' as equal in string comparison, so items with parent "" leave the group start at 0.
-        If (m_UltimaSerie <> Serie) Then
+        ' A new parent value, or the first item of a list (new or cleared for another model),
+        ' starts a new group at this index. Visual Basic treats Nothing and "" as equal in string
+        ' comparison, so items with parent "" leave the group start at 0.
+        If (m_UltimaSerie <> Serie) OrElse i = 0 Then
             m_UltimaSerie = Serie
             m_ultimoIndex = i
         End If
@@ -166,8 +167,8 @@ Public Class SerieItemLista
         ' m_PrimeraSerieNum ends as the size of the first group. Each later item is compared with
         ' the item at the same place in that group. With a first group S, M, L, the fourth item is
         ' checked against index 3 Mod 3 = 0, which is S. A mismatch sets SeriesIguales to False,
-        ' and nothing here sets it back. A shorter later group is not detected.
-        If (Count = 1) Then m_PrimeraSerieStr = Serie
+        ' and only the first item of a list sets it back. A shorter later group is not detected.
+        If (Count = 1) Then m_PrimeraSerieStr = Serie : m_SeriesIguales = True
 
         If (m_PrimeraSerieStr = Serie) Then
             m_PrimeraSerieNum = Count

@@ -101,16 +101,16 @@ Public Class Comunicacion
 
                 sSoloAltas = CStr(ServidorFTP.Value(6)).Trim
 
-                ' An empty list ends an export with a message, but ends an import only in C or S
-                ' mode. In T, Z and O modes an empty import list is expected and must fall through
-                ' to the transfer.
+                ' An empty list ends an export with a message, but ends an import only in C, W or
+                ' S mode. In T, Z and O modes an empty import list is expected and must fall
+                ' through to the transfer.
                 If objTXFiles.Count = 0 Then
                     If dir = eTXDirection.e_Exportacion Then
                         MsgBox(CIdiomaData.TRANS("No hay ficheros a exportar"))
                         bOk = True
                         Return errDesc
                     ElseIf dir = eTXDirection.e_Importacion Then
-                        If sSoloAltas.ToUpper = "C" Or sSoloAltas.ToUpper = "S" Then
+                        If sSoloAltas.ToUpper = "C" Or sSoloAltas.ToUpper = "W" Or sSoloAltas.ToUpper = "S" Then
                             MsgBox(CIdiomaData.TRANS("No hay ficheros configurados para importar"))
                             bOk = True
                             Return errDesc
@@ -135,6 +135,7 @@ Public Class Comunicacion
                 End If
                 If objTXFiles.Count = 0 Then
                     MsgBox(CIdiomaData.TRANS("No hay ficheros de backup a transferir"))
+                    bOk = True
                     Return errDesc
                 End If
                 bSoloFicherosTerminar = False
@@ -496,11 +497,11 @@ Public Class Comunicacion
                             If errDesc.IsError Then
                                 Return errDesc
                             End If
-                            ' For a new stock row, the code and family are filled from the article
-                            ' file only when the article exists there.
+                            ' A new stock row always gets the code; the family is filled from the
+                            ' article file only when the article exists there.
+                            objFRST.Value(0) = sCodigoArticulo
                             If objFArticulo IsNot Nothing Then
                                 sFamilia = CStr(objFArticulo.Value(1)).Trim
-                                objFRST.Value(0) = sCodigoArticulo
                                 objFRST.Value(1) = sFamilia
                             End If
                         End If
