@@ -80,18 +80,117 @@ Public Class TransferTests
         Return r
     End Function
 
-    ''' <summary>The FTP client with its control socket in sight.</summary>
+    ''' <summary>The FTP client with its control socket in sight; Tamano reads a "150" reply given here.</summary>
     Private Class FTPPrueba
         Inherits FTPConnection
-        Public Sub New()
-            MyBase.New("127.0.0.1", True, 5000, FtpServer.Puerto)
+        Private m_strRespuesta As String
+        Public Sub New(Optional ByVal bPasivo As Boolean = True)
+            MyBase.New("127.0.0.1", bPasivo, 5000, FtpServer.Puerto)
         End Sub
         Public ReadOnly Property BytesSinLeer As Integer
             Get
                 Return m_clientSocket.Available
             End Get
         End Property
+        Public Function Tamano(ByVal strRespuesta As String, ByRef lTamano As Long) As SocketError
+            m_strRespuesta = strRespuesta
+            Return WaitFileSize(lTamano)
+        End Function
+        Protected Overrides Function WaitForResponse(ByRef objResp() As FTPResponse) As SocketError
+            If m_strRespuesta Is Nothing Then Return MyBase.WaitForResponse(objResp)
+            objResp = New FTPResponse() {New FTPResponse(m_strRespuesta)}
+            Return New SocketError
+        End Function
     End Class
+
+    ''' <summary>Listing lines as a server sends them, read through a data connection.</summary>
+    Private Function Listado(ByVal ParamArray lineas() As String) As FTPFile()
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim dc As New DataConnection()
+        Assert.False(dc.Connect("127.0.0.1", CType(l.LocalEndpoint, Net.IPEndPoint).Port).IsError)
+        Using c As Net.Sockets.TcpClient = l.AcceptTcpClient()
+            Dim b() As Byte = Text.Encoding.ASCII.GetBytes(String.Join(vbCrLf, lineas) & vbCrLf)
+            c.GetStream().Write(b, 0, b.Length)
+        End Using
+        l.Stop()
+        Dim items() As FTPFile = Nothing
+        Dim err As SocketError = dc.ReceiveDirList("/", items)
+        dc.Close()
+        Assert.False(err.IsError, err.ToString())
+        Return items
+    End Function
+
+    Private Shared Function Campo(ByVal f As FTPFile, ByVal nombre As String) As Object
+        Return GetType(FTPFile).GetField(nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+    End Function
+
+    ''' <summary>
+    ''' Listings. Unix lines with a time and no year are from the last twelve months; DOS lines
+    ''' (IIS) carry the size, a 12-hour time and a two- or four-digit year. A name with a letter
+    ''' outside ASCII, listed by vsftpd, downloads by its listed name.
+    ''' </summary>
+    <Fact>
+    Public Sub LosListadosSeLeenEnteros()
+        Dim antes As Date = Now.AddDays(-2), manana As Date = Now.AddDays(1)
+        Dim unix As String = "-rw-r--r--    1 ftp      ftp            5 {0:MMM dd HH:mm} {1}"
+        Dim items() As FTPFile = Listado("05-14-99  09:23PM                 7525 DIA.ZIP",
+                                         "12-01-2003  12:05AM                  100 NOCHE.TXT",
+                                         String.Format(Globalization.CultureInfo.InvariantCulture, unix, antes, "ANTES.TXT"),
+                                         String.Format(Globalization.CultureInfo.InvariantCulture, unix, manana, "MANANA.TXT"))
+        Assert.Equal({"ANTES.TXT", "DIA.ZIP", "MANANA.TXT", "NOCHE.TXT"}, items.Select(Function(f) f.FileTitle))
+        Assert.Equal(antes.Year, CDate(Campo(items(0), "m_dtFileDate")).Year)
+        Assert.Equal(7525L, CLng(Campo(items(1), "m_lSize")))
+        Assert.Equal(#5/14/1999 9:23:00 PM#, CDate(Campo(items(1), "m_dtFileDate")))
+        Assert.Equal(manana.Year - 1, CDate(Campo(items(2), "m_dtFileDate")).Year)
+        Assert.Equal(#12/1/2003 12:05:00 AM#, CDate(Campo(items(3), "m_dtFileDate")))
+        Using srv As New FtpServer()
+            File.WriteAllText(Path.Combine(srv.Carpeta, "AÑO007.TXT"), "anual")
+            Dim ftp As New FTPPrueba()
+            Dim strDir As String = ""
+            Assert.False(ftp.Connect("anonymous", "x").IsError)
+            Assert.False(ftp.SetCurrentDir("upload").IsError)
+            Assert.False(ftp.GetDirFiles(strDir, items).IsError)
+            Assert.False(ftp.DownloadFile(items(0).FileTitle, Raiz & "Temp/A.TXT").IsError)
+            Assert.Equal("anual", File.ReadAllText(Raiz & "Temp/A.TXT"))
+            ftp.Dispose()
+        End Using
+    End Sub
+
+    ''' <summary>A "150" reply without "(N bytes)", which many servers send, leaves the size unknown.</summary>
+    <Fact>
+    Public Sub UnaRespuesta150SinTamano()
+        Dim ftp As New FTPPrueba()
+        Dim lTamano As Long
+        Assert.False(ftp.Tamano("150 Opening BINARY mode data connection for A.TXT (20 bytes).", lTamano).IsError)
+        Assert.Equal(20L, lTamano)
+        lTamano = 0
+        Assert.False(ftp.Tamano("150 Opening data connection.", lTamano).IsError)
+        Assert.Equal(0L, lTamano)
+    End Sub
+
+    ''' <summary>
+    ''' Active mode: the client listens and gives its port with PORT; the server connects to it to
+    ''' receive an upload and to send a download and a listing.
+    ''' </summary>
+    <Fact>
+    Public Sub ModoActivo()
+        Using srv As New FtpServer()
+            Escribir("Temp/ACT.TXT", "activo")
+            Dim ftp As New FTPPrueba(False)
+            Dim items() As FTPFile = Nothing, strDir As String = ""
+            Assert.False(ftp.Connect("anonymous", "x").IsError)
+            Assert.False(ftp.SetCurrentDir("upload").IsError)
+            Dim err As SocketError = ftp.UploadFile(Raiz & "Temp/ACT.TXT", "ACT007.TXT")
+            Assert.False(err.IsError, err.ToString())
+            Assert.Equal("activo" & vbCrLf, File.ReadAllText(Path.Combine(srv.Carpeta, "ACT007.TXT")))
+            Assert.False(ftp.DownloadFile("ACT007.TXT", Raiz & "Temp/VUELTA.TXT").IsError)
+            Assert.Equal("activo" & vbCrLf, File.ReadAllText(Raiz & "Temp/VUELTA.TXT"))
+            Assert.False(ftp.GetDirFiles(strDir, items).IsError)
+            Assert.Equal({"ACT007.TXT"}, items.Select(Function(f) f.FileTitle))
+            ftp.Dispose()
+        End Using
+    End Sub
 
     ''' <summary>
     ''' A download's closing "226" reply is read with it: left unread, every later reply is one

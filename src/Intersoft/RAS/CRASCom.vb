@@ -746,7 +746,7 @@ Public Class CRASCom
         Dim caracter_ansi As String
         Dim bytes As String = System.Text.Encoding.Unicode.GetString(cadena, 0, Tamano)
         Dim i As Integer
-        For i = 0 To Tamano
+        For i = 0 To bytes.Length - 1
             caracter_ansi = bytes.Substring(i, 1)
             ' The first NUL ends the string, so anything after it in the buffer is ignored.
             If Asc(caracter_ansi) = 0 Then

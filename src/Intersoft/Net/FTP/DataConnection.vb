@@ -83,14 +83,15 @@ Namespace Intersoft.Net.FTP
 			Try
 				If (m_bPassive = False) Then
 					'En este caso es cuando la IP es dinámica, "Listen/Accept".
+					Dim objEscucha As Socket = m_clientSocket
+					m_clientSocket = objEscucha.Accept()
+					objEscucha.Close()
 				End If
 
 				SourceStream = New System.IO.FileStream(PathName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
-				' CInt throws OverflowException for files longer than Int32.MaxValue bytes. The
-				' Catch below turns that into the returned error.
-				Dim Length As Integer = CInt(SourceStream.Length)
-				Dim TotFBytesRead As Integer = 0
+				Dim Length As Long = SourceStream.Length
+				Dim TotFBytesRead As Long = 0
 
 				' Create a 4K buffer.  4K is simply something I invented.
 				Dim Buffer(BlockSize) As Byte
@@ -138,6 +139,9 @@ Namespace Intersoft.Net.FTP
 			Try
 				If (m_bPassive = False) Then
 					'En este caso es cuando la IP es dinámica, "Listen/Accept".
+					Dim objEscucha As Socket = m_clientSocket
+					m_clientSocket = objEscucha.Accept()
+					objEscucha.Close()
 				End If
 
 				'Open the file... If exists, erase it
@@ -186,6 +190,9 @@ Namespace Intersoft.Net.FTP
 			Try
 				If (m_bPassive = False) Then
 					'En este caso es cuando la IP es dinámica, "Listen/Accept".
+					Dim objEscucha As Socket = m_clientSocket
+					m_clientSocket = objEscucha.Accept()
+					objEscucha.Close()
 				End If
 
 				Dim buff(BlockSize) As Byte
@@ -199,9 +206,9 @@ Namespace Intersoft.Net.FTP
 
 					If (BytesRead > 0) Then
 						' The whole listing is kept in memory and parsed only after the connection
-						' closes, so a line split across two reads is joined again. ASCII decoding
-						' turns bytes above 127 into '?'.
-						DataBuff &= Encoding.ASCII.GetString(buff, 0, BytesRead)
+						' closes, so a line split across two reads is joined again. Latin-1 keeps
+						' each byte as one character, so a name goes back to the server as the same bytes.
+						DataBuff &= Encoding.GetEncoding("iso-8859-1").GetString(buff, 0, BytesRead)
 					End If
 					iTotBytesRead += BytesRead
 				Loop While BytesRead > 0
@@ -274,10 +281,11 @@ Namespace Intersoft.Net.FTP
 						' Split time into minutes ad hours.
 						' strTokens(8)...this is for a full ftp listing. #99df.zip    7525    ftp        ftp     7525    May 29 15:22   99df.zip
 						If (strTokens(7).IndexOf(":") >= 0) Then
-							' A token such as "15:22" carries no year, so the year is fixed at
-							' 2001. Otherwise token 7 is the year and the time is 00:00.
+							' A token such as "15:22" carries no year: the date is this year's, or last
+							' year's if it is still to come. Otherwise token 7 is the year and the time is 00:00.
 							strTime = strTokens(7).Split(":"c)
-							strDate = "2001"
+							strDate = Now.Year.ToString
+							If MonthToNumber(strTokens(5)) * 100 + Int32.Parse(strTokens(6)) > Now.Month * 100 + Now.Day Then strDate = (Now.Year - 1).ToString
 						Else
 							'STRANGE FTP
 							strTime = New String() {"0", "0"}
@@ -301,22 +309,24 @@ Namespace Intersoft.Net.FTP
 						' blank lines, are skipped.
 						tmp = strTokens(0).Split("-"c)
 
-						' Get year in the format 20xx from a date like this: 80-05-24
-						strDate = "20" & tmp(2)
+						' Get a four-digit year from a date like this: 05-24-80 (1980) or 05-24-1980
+						strDate = Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Int32.Parse(tmp(2))).ToString
 						' Example: 1999/05/14 09:23PM
 						Dim strTime() As String
 
 						' Format 05:08PM
 						strTime = strTokens(1).Split(":"c)
-						' Keeps two characters of the minutes, dropping the AM/PM suffix.
+						' Keeps two characters of the minutes; an AM/PM suffix turns the hour into 0-23.
 						strTime(1) = strTime(1).Substring(0, 2)
+						If strTokens(1).ToUpper.EndsWith("AM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12).ToString
+						If strTokens(1).ToUpper.EndsWith("PM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12 + 12).ToString
 
 						Dim d As New DateTime(Int32.Parse(strDate), Int32.Parse(tmp(0)), Int32.Parse(tmp(1)), Int32.Parse(strTime(0)), Int32.Parse(strTime(1)), 0)
 						' Add to collection...
 						If (strTokens(2).ToUpper = "<DIR>") Then
 							objItems(lTotItems) = New FTPFile(strTokens(3), 0, strTokens(2), "", "", d, True, CurrentFTPDirectory)
 						Else
-							objItems(lTotItems) = New FTPFile(strTokens(3), 0, 0, "", "", d, False, CurrentFTPDirectory)
+							objItems(lTotItems) = New FTPFile(strTokens(3), Int64.Parse(strTokens(2)), 0, "", "", d, False, CurrentFTPDirectory)
 						End If
 						RaiseEvent ListadoFichero(objItems(lTotItems))
 						lTotItems += 1

@@ -149,6 +149,13 @@ Public Class FTPConnection
                 'Conectamos el socket de escucha de datos
                 objError = Me.m_objDataConn.Connect()
                 If objError.IsError Then Return objError
+                Dim objEndPoint As System.Net.IPEndPoint = Me.m_objDataConn.LocalEndPoint
+                strHost = objEndPoint.Address.ToString.Replace(".", ",") & "," & CInt(Math.Floor(objEndPoint.Port / 256)).ToString & "," & (objEndPoint.Port Mod 256).ToString
+                'Especificamos el puerto en el que el servidor se conectara para recoger los datos
+                objError = Me.SendCommand("PORT " & strHost)
+                If objError.IsError Then Return objError
+                objError = Me.WaitForOKResponse("Al enviar el puerto de escucha")
+                If objError.IsError Then Return objError
             Else
                 'Modo pasivo
                 objError = Me.SendCommand("PASV")
@@ -489,7 +496,7 @@ Public Class FTPConnection
             Dim arrSend(1024) As Byte
             Dim iBytesSent As Integer
             RaiseEvent Debug(0, Command)
-            arrSend = System.Text.UTF7Encoding.ASCII.GetBytes(Command & Convert.ToChar(13) & Convert.ToChar(10))
+            arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & Convert.ToChar(13) & Convert.ToChar(10)) 'Los nombres, con los mismos bytes del listado
             Dim iTotalSent As Integer = 0
             Do 'Enviamos el comando
                 objError = Me.SendToSocket(arrSend, iBytesSent)
@@ -665,6 +672,7 @@ Public Class FTPConnection
                 If objFTPResp.Codigo = "150" Then
                     Dim iPos As Integer = strTemp.IndexOf("(")
                     Dim iPos2 As Integer = strTemp.IndexOf(")", iPos + 1)
+                    If iPos < 0 Or iPos2 < 0 Then iPos2 = iPos + 1 'Sin "(N bytes)": tamaño desconocido
                     strTemp = strTemp.Substring(iPos + 1, iPos2 - iPos - 1)
                     Dim i As Integer
                     For i = 0 To strTemp.Length - 1
