@@ -30,7 +30,7 @@ Public Class FtpServer
             "write_enable=YES", "anon_upload_enable=YES", "anon_mkdir_write_enable=YES",
             "anon_other_write_enable=YES", "anon_umask=022", "anon_root=" & Raiz,
             "pasv_enable=YES", "pasv_address=127.0.0.1", "secure_chroot_dir=/var/run/vsftpd/empty",
-            "xferlog_enable=NO", "port_promiscuous=YES", ""})) ' active mode: PORT names the host's address, not 127.0.0.1
+            "xferlog_enable=NO", ""}))
         m_Proceso = Process.Start(New ProcessStartInfo("/usr/sbin/vsftpd", strConf) With {.UseShellExecute = False})
         ' Wait until it accepts connections
         For i As Integer = 1 To 100

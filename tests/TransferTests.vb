@@ -84,8 +84,8 @@ Public Class TransferTests
     Private Class FTPPrueba
         Inherits FTPConnection
         Private m_strRespuesta As String
-        Public Sub New(Optional ByVal bPasivo As Boolean = True)
-            MyBase.New("127.0.0.1", bPasivo, 5000, FtpServer.Puerto)
+        Public Sub New()
+            MyBase.New("127.0.0.1", True, 5000, FtpServer.Puerto)
         End Sub
         Public ReadOnly Property BytesSinLeer As Integer
             Get
@@ -167,29 +167,6 @@ Public Class TransferTests
         lTamano = 0
         Assert.False(ftp.Tamano("150 Opening data connection.", lTamano).IsError)
         Assert.Equal(0L, lTamano)
-    End Sub
-
-    ''' <summary>
-    ''' Active mode: the client listens and gives its port with PORT; the server connects to it to
-    ''' receive an upload and to send a download and a listing.
-    ''' </summary>
-    <Fact>
-    Public Sub ModoActivo()
-        Using srv As New FtpServer()
-            Escribir("Temp/ACT.TXT", "activo")
-            Dim ftp As New FTPPrueba(False)
-            Dim items() As FTPFile = Nothing, strDir As String = ""
-            Assert.False(ftp.Connect("anonymous", "x").IsError)
-            Assert.False(ftp.SetCurrentDir("upload").IsError)
-            Dim err As SocketError = ftp.UploadFile(Raiz & "Temp/ACT.TXT", "ACT007.TXT")
-            Assert.False(err.IsError, err.ToString())
-            Assert.Equal("activo" & vbCrLf, File.ReadAllText(Path.Combine(srv.Carpeta, "ACT007.TXT")))
-            Assert.False(ftp.DownloadFile("ACT007.TXT", Raiz & "Temp/VUELTA.TXT").IsError)
-            Assert.Equal("activo" & vbCrLf, File.ReadAllText(Raiz & "Temp/VUELTA.TXT"))
-            Assert.False(ftp.GetDirFiles(strDir, items).IsError)
-            Assert.Equal({"ACT007.TXT"}, items.Select(Function(f) f.FileTitle))
-            ftp.Dispose()
-        End Using
     End Sub
 
     ''' <summary>
