@@ -695,8 +695,6 @@ SIGUIENTE_FICHERO_ZIPPED:
     End Class
 
     Public Function Inicializar(ByVal drServidor As CFileRow, ByVal objFiles As CTXFiles, ByVal dir As eTXDirection, ByVal bImportarTodos As Boolean, ByVal bBackup As Boolean, ByVal bComprimirFicheros As Boolean) As Boolean
-        Dim objError As New CErrorDesc
-
         m_dir = dir
         m_drServidor = drServidor
         m_objFiles = objFiles
@@ -729,8 +727,6 @@ SIGUIENTE_FICHERO_ZIPPED:
     End Function
 
     Private Sub cmdCancelar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancelar.Click
-        Dim objError As New CErrorDesc
-
         If m_eCommState = eEstadosComuniacion.eIdle Then
             Me.DialogResult = CerrarForm(System.Windows.Forms.DialogResult.OK)
         Else
@@ -1370,7 +1366,6 @@ SIGUIENTE_FICHERO_ZIPPED:
 
 
     Private Sub m_objFTP_ListadoFichero(ByVal objFile As FTPFile) Handles m_objFTP.ListadoFichero
-        Dim objError As New CErrorDesc
         Dim strPath, strFichAgente, strExtension As String
         Dim objTXFile As CTXFile
         Dim bFicEmpresa, bFicAgente As Boolean
@@ -1504,7 +1499,6 @@ SIGUIENTE_FICHERO_ZIPPED:
 
     Private Function DescomprimirArchivos() As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strLocalSource As String = "frmTXFiles::DescromprimirArchivos"
         Dim objDescomprimirZIP As CDescompresionZIP = Nothing
         Dim objDescomprimirZIPHtml As CDescompresionZIPHtml = Nothing
         Dim objFicheroExp As CTXFile

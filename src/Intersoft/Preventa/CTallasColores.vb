@@ -225,7 +225,6 @@ Public Class CTallasColores
         Dim Longitud As Integer
         Dim PosicionInicial As Integer
         Dim Offset As Integer
-        Dim ComodinActivado As Boolean
         Dim PosicionFinal As Integer
         Dim Filtro As Collection
 
@@ -234,7 +233,6 @@ Public Class CTallasColores
         Filtro = New Collection()
 
         strCodArticulo = strCodArticulo.PadLeft(18, " ")
-        ComodinActivado = False
 
         PosicionFinal = m_drsFormato.Count - 1
 

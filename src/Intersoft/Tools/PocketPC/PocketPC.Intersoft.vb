@@ -22,7 +22,7 @@ Namespace Intersoft.Tools.PocketPC
             Dim hform As IntPtr = Windows.FindWindow(Nothing, stTmp)
             ' A missing window gives a zero handle, and the result of SetForegroundWindow is not
             ' checked.
-            Dim resultado As Boolean = Windows.SetForegroundWindow(hform)
+            Windows.SetForegroundWindow(hform)
         End Sub
 
         ''' <summary>
