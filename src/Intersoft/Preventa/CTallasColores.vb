@@ -358,9 +358,7 @@ Public Class CTallasColores
                     ' not set.
                     If Longitud = (m_drsFormato.Count - 1) Then
                         For i = 0 To m_drsFormato.Count - 2
-                            Dim str1 As String
-                            str1 = strAux(i + 1)
-                            If str1.Trim() = CStr(m_drsFormato.Item(i + 1).Value(3)).Trim() Then
+                            If strAux(i + 1).Trim() = CStr(m_drsFormato.Item(i + 1).Value(3)).Trim() Then
                                 Return cError
                             End If
                         Next

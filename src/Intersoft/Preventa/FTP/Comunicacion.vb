@@ -454,10 +454,8 @@ Public Class Comunicacion
             ' returns Nothing also advances it. For example, 3 records give a range of 1..4, reads
             ' at i = 0..3, and the final empty read shows 4.
             If objProgressBar IsNot Nothing Then
-                Dim Minimum As Int32 = 1
-                Dim Maximum As Int32 = CType(objCargaData.NumRegistros + 1, Int32)
-                objProgressBar.Minimum = Minimum
-                objProgressBar.Maximum = Maximum
+                objProgressBar.Minimum = 1
+                objProgressBar.Maximum = objCargaData.NumRegistros + 1
             End If
 
             i = 0
