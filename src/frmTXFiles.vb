@@ -14,7 +14,6 @@ Imports PocketPC.Intersoft.Database.Tablas.Configuracion
 Imports PocketPC.Intersoft.Database.Tablas.Importacion
 Imports PocketPC.Intersoft.Preventa.FTP
 Imports PocketPC.Intersoft.Tools
-Imports System.Collections.Specialized
 Imports System.Threading
 
 Public Class frmTXFiles
@@ -193,7 +192,7 @@ Public Class frmTXFiles
                 Throw New Exception("No se conecto por RAS en un tiempo maximo")
 
             Catch ex As Exception
-                objRasError.Publish(ex, CType(Nothing, NameValueCollection))
+                objRasError.Publish(ex, Nothing)
             End Try
             RaiseEvent RASError(objRasError)
         End Sub
@@ -487,7 +486,7 @@ SIGUIENTE_FICHERO_ZIPPED:
                 End If
 
             Catch ex As Exception
-                objError.Publish(ex, CType(Nothing, NameValueCollection))
+                objError.Publish(ex, Nothing)
             Finally
                 If objFolderDest Is Nothing = False Then
                     objFolderDest = Nothing
@@ -659,7 +658,7 @@ SIGUIENTE_FICHERO_ZIPPED:
                 End If
 
             Catch ex As Exception
-                objError.Publish(ex, CType(Nothing, NameValueCollection))
+                objError.Publish(ex, Nothing)
             Finally
                 If objFolderDest Is Nothing = False Then
                     objFolderDest = Nothing
@@ -1082,7 +1081,7 @@ SIGUIENTE_FICHERO_ZIPPED:
             End If
 
         Catch ex As Exception
-            objError.Publish(ex, CType(Nothing, NameValueCollection))
+            objError.Publish(ex, Nothing)
             ProcesarError(objError)
         End Try
     End Sub
@@ -1303,7 +1302,7 @@ SIGUIENTE_FICHERO_ZIPPED:
     Public Sub ProcesarError(ByVal objMessage As IErrorDesc)
         If Me.InvokeRequired Then Me.Invoke(New Action(Of IErrorDesc)(AddressOf ProcesarError), New Object() {objMessage}) : Return
         m_objError = New CErrorDesc
-        m_objError.Publish(objMessage.InnerException, CType(Nothing, NameValueCollection))
+        m_objError.Publish(objMessage.InnerException, Nothing)
 
         If m_bCancel = True Then
             Me.ActualizarMenuCancel(Traducir("Cancelar"), True)
@@ -1528,7 +1527,7 @@ SIGUIENTE_FICHERO_ZIPPED:
 
 
         Catch ex As Exception
-            objError.Publish(ex, CType(Nothing, NameValueCollection))
+            objError.Publish(ex, Nothing)
 
         Finally
             If Not objDescomprimirZIP Is Nothing Then
@@ -1598,7 +1597,7 @@ SIGUIENTE_FICHERO_ZIPPED:
             Next
 
         Catch ex As Exception
-            objError.Publish(ex, CType(Nothing, NameValueCollection))
+            objError.Publish(ex, Nothing)
         End Try
 
         Return objError
