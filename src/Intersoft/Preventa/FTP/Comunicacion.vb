@@ -28,10 +28,10 @@ Public Class Comunicacion
                                        ByVal dir As eTXDirection, _
                                        ByRef bOk As Boolean) As IErrorDesc
         Dim errDesc As New CErrorDesc
-        Dim sSoloAltas As String
+        Dim sModo As String
         Dim objTXFiles As CTXFiles
-        Dim bSoloAltas As Boolean
-        Dim bSoloFicherosTerminar As Boolean
+        Dim bComprimirFicheros As Boolean
+        Dim bImportarTodos As Boolean
         Dim bSoloCabeceras As Boolean
         Dim frmTX2 As frmSelTXFiles
         Dim frmCierre_ As frmCierre
@@ -44,10 +44,10 @@ Public Class Comunicacion
             ' Column 6 of the server row holds the transfer mode letter. T and Z take all sales,
             ' signature and stock files. C and W take only the configured files, headers only. S
             ' takes configured files, and O takes all files, both through a selection screen.
-            sSoloAltas = CStr(ServidorFTP.Value(6)).Trim
+            sModo = CStr(ServidorFTP.Value(6)).Trim
 
             If Not bBackup Then
-                Select Case sSoloAltas.ToUpper
+                Select Case sModo.ToUpper
                     Case "T", "Z"
                         bSoloCabeceras = False
                         errDesc = LlenarListaConFicherosTransferencia(objTXFiles, True, ServidorFTP, dir)
@@ -64,7 +64,7 @@ Public Class Comunicacion
                     ' error.
                     Case Else
                         Throw New Exception("Valor erroneo en la configuracion de los datos del Servidor FTP " & vbCrLf _
-                                            & "(Valor='" & sSoloAltas & "', Posibles: T/C/S/O)")
+                                            & "(Valor='" & sModo & "', Posibles: T/C/S/O)")
                 End Select
 
                 If errDesc.IsError Then
@@ -72,7 +72,7 @@ Public Class Comunicacion
                 End If
 
                 If objTXFiles.Count > 0 Then
-                    Select Case sSoloAltas.ToUpper
+                    Select Case sModo.ToUpper
                         Case "S"
                             frmTX2 = New frmSelTXFiles
                             If frmTX2.Inicializar(objTXFiles, bSoloCabeceras, dir) Then
@@ -99,7 +99,7 @@ Public Class Comunicacion
                     End Select
                 End If
 
-                sSoloAltas = CStr(ServidorFTP.Value(6)).Trim
+                sModo = CStr(ServidorFTP.Value(6)).Trim
 
                 ' An empty list ends an export with a message, but ends an import only in C, W or
                 ' S mode. In T, Z and O modes an empty import list is expected and must fall
@@ -110,7 +110,7 @@ Public Class Comunicacion
                         bOk = True
                         Return errDesc
                     ElseIf dir = eTXDirection.e_Importacion Then
-                        If sSoloAltas.ToUpper = "C" Or sSoloAltas.ToUpper = "W" Or sSoloAltas.ToUpper = "S" Then
+                        If sModo.ToUpper = "C" Or sModo.ToUpper = "W" Or sModo.ToUpper = "S" Then
                             MsgBox(CIdiomaData.TRANS("No hay ficheros configurados para importar"))
                             bOk = True
                             Return errDesc
@@ -118,14 +118,14 @@ Public Class Comunicacion
                     End If
                 End If
 
-                bSoloFicherosTerminar = False
+                bImportarTodos = False
                 ' dir is tested as a bit flag, so any direction value that includes the import bit
                 ' counts here. In T, Z and O modes the file list gathers only export files, so an
-                ' import in those modes always arrives with an empty list. It goes ahead with only
-                ' the files needed to finish.
+                ' import in those modes always arrives with an empty list. The transfer screen then
+                ' imports the agent's files it finds on the server.
                 If (dir And eTXDirection.e_Importacion) = eTXDirection.e_Importacion Then
-                    If sSoloAltas.ToUpper = "T" Or sSoloAltas.ToUpper = "Z" Or sSoloAltas.ToUpper = "O" Then
-                        bSoloFicherosTerminar = True
+                    If sModo.ToUpper = "T" Or sModo.ToUpper = "Z" Or sModo.ToUpper = "O" Then
+                        bImportarTodos = True
                     End If
                 End If
             Else
@@ -138,22 +138,22 @@ Public Class Comunicacion
                     bOk = True
                     Return errDesc
                 End If
-                bSoloFicherosTerminar = False
-                ' A backup always transfers as an export and never uses the finish-only files.
+                bImportarTodos = False
+                ' A backup always transfers as an export and imports none of the server's files.
                 ' Because bBackup is True, the closing screen is skipped.
                 dir = eTXDirection.e_Exportacion
             End If
 
             m_frmTXFiles = New frmTXFiles
-            ' Z and W are compared without ToUpper, so only the uppercase letters set bSoloAltas.
-            ' Modes Z and W otherwise behave like T and C.
-            If sSoloAltas = "Z" Or sSoloAltas = "W" Then
-                bSoloAltas = True
+            ' Z and W are compared without ToUpper, so only the uppercase letters set
+            ' bComprimirFicheros. Modes Z and W otherwise behave like T and C.
+            If sModo = "Z" Or sModo = "W" Then
+                bComprimirFicheros = True
             Else
-                bSoloAltas = False
+                bComprimirFicheros = False
             End If
 
-            m_frmTXFiles.Inicializar(ServidorFTP, objTXFiles, dir, bSoloFicherosTerminar, bBackup, bSoloAltas)
+            m_frmTXFiles.Inicializar(ServidorFTP, objTXFiles, dir, bImportarTodos, bBackup, bComprimirFicheros)
             m_frmTXFiles.MostrarForm(frmParent, True)
 
             If m_frmTXFiles.ErrorObject IsNot Nothing Then
@@ -206,7 +206,7 @@ Public Class Comunicacion
         Dim sCodigoServer As String
         Dim sNombreFichero As String
         Dim sNombreFicheroBase As String
-        Dim sDirRemoto As String
+        Dim sDirDatos As String
         Dim sDirLocal As String
         Dim oDirectory As System.IO.DirectoryInfo
         Dim oFiles() As System.IO.FileInfo
@@ -290,7 +290,7 @@ Public Class Comunicacion
                 'Transferencia seleccionada
                 objFTDV = New CFileTransferData
                 If (dir And eTXDirection.e_Importacion) = eTXDirection.e_Importacion Then
-                    sDirRemoto = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_DATOS)
+                    sDirDatos = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_DATOS)
 
                     errDesc = objFTDV.BuscarPorCodigo(sCodigoServer, _
                                                       CFileTransferData.eDireccion.e_Importacion, _
@@ -369,7 +369,7 @@ Public Class Comunicacion
         Dim objFDVT As CFileTransferData
         Dim sCodigoServer As String
         Dim sNombreFicheroBase As String
-        Dim sDirRemoto As String
+        Dim sDirBackup As String
         Dim oDirectory As System.IO.DirectoryInfo
         Dim oFiles() As System.IO.FileInfo
         Dim sRuta As String
@@ -383,8 +383,8 @@ Public Class Comunicacion
             objTXFiles = New CTXFiles
             sCodigoServer = CStr(objServer.Value(0)).Trim
 
-            sDirRemoto = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup)
-            oDirectory = New System.IO.DirectoryInfo(sDirRemoto)
+            sDirBackup = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup)
+            oDirectory = New System.IO.DirectoryInfo(sDirBackup)
             oFiles = oDirectory.GetFiles("*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_VENTA))
 
             For Each oFile In oFiles
