@@ -1261,7 +1261,7 @@ SIGUIENTE_FICHERO_ZIPPED:
 
                 Me.lblInfo.Text = CIdiomaData.TRANS("Procesando indices")
                 CWaitCursor.ShowWaitCursor(True)
-                Dim m_objTXData As New CArticuloData
+                Dim objArticuloData As New CArticuloData
                 CWaitCursor.ShowWaitCursor(False)
 
                 Me.lblInfo.Text = CIdiomaData.TRANS("Procesando carga")

@@ -310,7 +310,7 @@ Public Class CTallasColores
         Dim Filtro As Collection
         Dim strAux() As String
         Dim objIndex As CRangeIndex
-        Dim Longitud As Integer
+        Dim NumSeries As Integer
         Dim i As Integer
 
         Try
@@ -331,12 +331,11 @@ Public Class CTallasColores
 
             For Each strAux In Filtro
 
-                Longitud = 0
+                NumSeries = 0
 
-                ' Longitud here counts the series parts present, not characters.
                 For j As Integer = 1 To 3
                     If Not (strAux(j) Is Nothing) Then
-                        Longitud = Longitud + 1
+                        NumSeries = NumSeries + 1
                     End If
                 Next
 
@@ -356,7 +355,7 @@ Public Class CTallasColores
                     ' is present. If any part equals the wildcard Value(3) of its format row, the
                     ' method returns at once, with drArticuloBuscado Nothing and strTroceoCodigo
                     ' not set.
-                    If Longitud = (m_drsFormato.Count - 1) Then
+                    If NumSeries = (m_drsFormato.Count - 1) Then
                         For i = 0 To m_drsFormato.Count - 2
                             If strAux(i + 1).Trim() = CStr(m_drsFormato.Item(i + 1).Value(3)).Trim() Then
                                 Return cError

@@ -421,12 +421,12 @@ Public Class Comunicacion
         Dim objFRST As CFileRow
         Dim objFArticulo As CFileRow
         Dim errDesc As New CErrorDesc
-        Dim sRow As String
+        Dim sTipoCarga As String
         Dim i As Int32
         Dim sCodigoArticulo As String
-        Dim sCoste As Decimal
-        Dim sPVP As Decimal
-        Dim sImporte As Decimal
+        Dim nCargado1 As Decimal
+        Dim nCargado2 As Decimal
+        Dim nCargado3 As Decimal
         Dim objArticuloData As Importacion.CArticuloData
         Dim sFamilia As String
         Dim c_Me As String = GetType(Comunicacion).Name & "::ProcesarCarga()"
@@ -472,7 +472,7 @@ Public Class Comunicacion
                     Return errDesc
                 Else
                     If objFAR IsNot Nothing Then
-                        sRow = CStr(objFAR.Value(1))
+                        sTipoCarga = CStr(objFAR.Value(1))
                         sCodigoArticulo = CStr(objFAR.Value(0)).Trim
                         errDesc = objStockData.BuscarPorCodigo(sCodigoArticulo, _
                                                                 objFRST, _
@@ -508,14 +508,14 @@ Public Class Comunicacion
                         ' stock columns 5-7, e.g. stock 10 plus load 4 gives 14. "E" zeroes stock
                         ' columns 2-4 and replaces 5-7 with the load values. Any other type
                         ' changes no amounts, but the row is still written.
-                        Select Case sRow
+                        Select Case sTipoCarga
                             Case "A"
-                                sCoste = CDec(objFRST.Value(5))
-                                sPVP = CDec(objFRST.Value(6))
-                                sImporte = CDec(objFRST.Value(7))
-                                objFRST.Value(5) = sCoste + objFAR.Value(2)
-                                objFRST.Value(6) = sPVP + objFAR.Value(3)
-                                objFRST.Value(7) = sImporte + objFAR.Value(4)
+                                nCargado1 = CDec(objFRST.Value(5))
+                                nCargado2 = CDec(objFRST.Value(6))
+                                nCargado3 = CDec(objFRST.Value(7))
+                                objFRST.Value(5) = nCargado1 + objFAR.Value(2)
+                                objFRST.Value(6) = nCargado2 + objFAR.Value(3)
+                                objFRST.Value(7) = nCargado3 + objFAR.Value(4)
 
                             Case "E"
                                 objFRST.Value(2) = CDec(0)
