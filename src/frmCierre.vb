@@ -278,11 +278,11 @@ Public Class frmCierre
 
             ' One unload header is written per closing, under the counter value just taken.
             oCargaHead.CrearFileRow(oRowCabecera)
-            oRowCabecera.Value(2) = "000"
-            oRowCabecera.Value(3) = Date.Now
-            oRowCabecera.Value(0) = sCodCarga
-            oRowCabecera.Value(1) = Tablas.Temporales.CCargaLineaData.TipoNotaCarga(Tablas.Temporales.CCargaLineaData.eTipoCarga.c_Descarga)
-            oRowCabecera.Value(4) = "Borrado Stock"
+            oRowCabecera.Value(CCargaCabeceraData.CampoIndex.c_COD_AGENTE) = "000"
+            oRowCabecera.Value(CCargaCabeceraData.CampoIndex.c_FECHA) = Date.Now
+            oRowCabecera.Value(CCargaCabeceraData.CampoIndex.c_NUM_CARGA) = sCodCarga
+            oRowCabecera.Value(CCargaCabeceraData.CampoIndex.c_COD_TIPO_CARGA) = Tablas.Temporales.CCargaLineaData.TipoNotaCarga(Tablas.Temporales.CCargaLineaData.eTipoCarga.c_Descarga)
+            oRowCabecera.Value(CCargaCabeceraData.CampoIndex.c_OBSERVACIONES) = "Borrado Stock"
             oCargaHead.AgregarAlFinal(oRowCabecera)
 
             oCargaHead.CerrarFichero()
@@ -321,12 +321,12 @@ Public Class frmCierre
 
                         ' Only products with some positive remaining level get an unload line.
                         ' The quantities use the same formula as ActualizarStock.
-                        oRowCabecera.Value(1) = Tablas.Temporales.CCargaLineaData.TipoNotaCarga(Tablas.Temporales.CCargaLineaData.eTipoCarga.c_Descarga)
-                        oRowCabecera.Value(0) = sCodCarga
-                        oRowCabecera.Value(2) = oRow.Value(0)
-                        oRowCabecera.Value(3) = nUnidad1_1 + nUnidad1_2 - nSalida1
-                        oRowCabecera.Value(4) = nUnidad2_1 + nUnidad2_2 - nSalida2
-                        oRowCabecera.Value(5) = nUnidad3_1 + nUnidad3_2 - nSalida3
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_COD_TIPO_CARGA) = Tablas.Temporales.CCargaLineaData.TipoNotaCarga(Tablas.Temporales.CCargaLineaData.eTipoCarga.c_Descarga)
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_NUM_CARGA) = sCodCarga
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_COD_ARTICULO) = oRow.Value(0)
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_UNIDADES_1) = nUnidad1_1 + nUnidad1_2 - nSalida1
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_UNIDADES_2) = nUnidad2_1 + nUnidad2_2 - nSalida2
+                        oRowCabecera.Value(Tablas.Exportacion.CCargaLineaData.CampoIndex.c_UNIDADES_3) = nUnidad3_1 + nUnidad3_2 - nSalida3
                         oCargaLine.AgregarAlFinal(oRowCabecera)
                     End If
                 End If

@@ -864,10 +864,10 @@ SIGUIENTE_FICHERO_ZIPPED:
         Try
             CWaitCursor.ShowWaitCursor(True)
             m_objFinalFile = New CFicheroFinal
-            strServidor = CType(m_drServidor.Value(2), String).Trim
+            strServidor = CType(m_drServidor.Value(CServidorFTPData.eFields.ServidorFTP), String).Trim
             m_strUser = CType(m_drServidor.Value(4), String).Trim
             m_strPassword = CType(m_drServidor.Value(5), String).Trim
-            Dim strConexionRAS As String = CType(m_drServidor.Value(8), String).Trim
+            Dim strConexionRAS As String = CType(m_drServidor.Value(CServidorFTPData.eFields.ConexionRAS), String).Trim
             iPuerto = CInt(m_drServidor.Value(3))
             iTimeOut = CInt(m_drServidor.Value(7))
             m_objFTP = New FTPConnection(strServidor, True, iTimeOut, iPuerto)
@@ -948,7 +948,7 @@ SIGUIENTE_FICHERO_ZIPPED:
                         Me.lvwFiles.Items.Clear()
                         prgBar.Value = 0
                         prgTotal.Value = 0
-                        Dim strConexionRAS As String = CType(m_drServidor.Value(8), String).Trim
+                        Dim strConexionRAS As String = CType(m_drServidor.Value(CServidorFTPData.eFields.ConexionRAS), String).Trim
                         If strConexionRAS.Length > 0 Then
                             Me.lblInfo.Text = CIdiomaData.TRANS("Llamando")
                             m_objRasConn = New CRasComm(strConexionRAS)
@@ -1193,7 +1193,7 @@ SIGUIENTE_FICHERO_ZIPPED:
                         m_objRasConn.Desconectar()
                         m_objRasConn = Nothing
 
-                        Dim strConexionRAS As String = CType(m_drServidor.Value(8), String).Trim
+                        Dim strConexionRAS As String = CType(m_drServidor.Value(CServidorFTPData.eFields.ConexionRAS), String).Trim
                         m_objRasConn = New CRasComm(strConexionRAS)
                         AddHandler m_objRasConn.Conectado, AddressOf ComandoFinalizado
                         AddHandler m_objRasConn.RASError, AddressOf ProcesarError
@@ -1236,7 +1236,7 @@ SIGUIENTE_FICHERO_ZIPPED:
             m_objFTP.Dispose()
             m_objFTP = Nothing
 
-            Dim strConexionRAS As String = CType(m_drServidor.Value(8), String).Trim
+            Dim strConexionRAS As String = CType(m_drServidor.Value(CServidorFTPData.eFields.ConexionRAS), String).Trim
             If strConexionRAS.Length > 0 Then
                 RemoveHandler m_objRasConn.Conectado, AddressOf ComandoFinalizado
                 RemoveHandler m_objRasConn.RASError, AddressOf ProcesarError
