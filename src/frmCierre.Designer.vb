@@ -4,7 +4,6 @@ Partial Class frmCierre
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         MyBase.Dispose(disposing)
     End Sub
-    Friend WithEvents lstPendiente As System.Windows.Forms.ListView
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents rbtnVaciar As System.Windows.Forms.RadioButton
     Friend WithEvents rbtnMantener As System.Windows.Forms.RadioButton

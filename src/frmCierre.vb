@@ -24,15 +24,6 @@ Public Class frmCierre
     ''' the sales were cleared. It becomes c_ES_OK only after a successful deletion.
     ''' </summary>
     Public m_ExitSeleccion As ExitSeleccion = ExitSeleccion.c_ES_CANCEL
-    Private m_bShowCancelButton As Boolean
-    Private m_bCheckRiesgoMaximo As Boolean
-    Private m_drCliente As CFileRow
-    Private m_bActualizar As Boolean
-    Private m_TotalPendienteSel As Double
-    Private m_NumPendienteSel As Long
-    Private m_UltimoNumRecibo As String = ""
-    Private teclado As NumberPanel
-    Private controller1 As TextBoxController
 
     Public Sub New()
         MyBase.New()
@@ -54,7 +45,6 @@ Public Class frmCierre
         Traducir(Me, "Borrado de Ventas")
     End Sub
 
-    Private WithEvents m_lvwPendiente As ListViewTable
     Public Function Inicializar() As Boolean
         Dim oErrorDesc As New CErrorDesc
         Dim oStock As CStockData

@@ -40,14 +40,4 @@ Namespace Intersoft.Controls
         End Property
     End Class
 
-    ' Tipos de campos de frmCierre que el código no usa
-    Public Class ListViewTable
-    End Class
-
-    Public Class NumberPanel
-    End Class
-
-    Public Class TextBoxController
-    End Class
-
 End Namespace
