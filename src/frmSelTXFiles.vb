@@ -14,10 +14,7 @@ Public Class frmSelTXFiles
     ''' Empieza en CANCEL: cerrar la pantalla de cualquier forma que no sea Aceptar es cancelar.
     ''' </summary>
     Private m_ExitSeleccion As eExitSeleccion = eExitSeleccion.c_ES_CANCEL
-    Private m_objTXFiles As CTXFiles
     Private m_objOUTTXFiles As CTXFiles
-    Private m_bSoloCabeceras As Boolean
-    Private m_dir As eTXDirection
 
     Friend WithEvents mnuMain As System.Windows.Forms.MainMenu
     Friend WithEvents mnuAceptar As System.Windows.Forms.MenuItem
@@ -100,9 +97,6 @@ Public Class frmSelTXFiles
         Dim oItem As System.Windows.Forms.ListViewItem
 
         Try
-            m_objTXFiles = objTXFiles
-            m_bSoloCabeceras = bSoloCabeceras
-            m_dir = dir
             m_objOUTTXFiles = New CTXFiles
 
             Me.lvwFicheros.Columns.Clear()
