@@ -93,8 +93,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
             ' built.
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
-
             ReDim m_Columnas(5)
 
             ' Layout is number 10, type 2, amount 8, date 16 and remarks 60, each starting where
@@ -231,8 +229,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Sub New()
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
-
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
 
             ReDim m_Columnas(4)
 
@@ -398,8 +394,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
-
             ReDim m_Columnas(42)
 
             ' The first argument and the array slot equal the CampoIndex position. Rows are read
@@ -540,8 +534,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Sub New()
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
-
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
 
             ReDim m_Columnas(20)
 

@@ -101,8 +101,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
             ' data, so all export tables follow one setting.
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim err As New PocketPC.Intersoft.Errors.CErrorDesc
-
             ' ReDim 28 gives slots 0 to 28, one more than the 28 fields. This matches the
             ' last-index + 1 sizing the other tables use. Adding a field here means raising this
             ' bound by hand.
@@ -234,8 +232,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Sub New()
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
-
-            Dim err As New PocketPC.Intersoft.Errors.CErrorDesc
 
             ' Sized as last index + 1, giving 11 slots for 10 fields. A member appended to the
             ' enum gets a slot automatically but still needs its CFileColumn below.
@@ -549,8 +545,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim err As New PocketPC.Intersoft.Errors.CErrorDesc
-
             ReDim Me.m_Columnas(CampoIndex.c_OBSERVACIONES + 1)
 
             'campo   pos    long  tipo          oblig   predet        alineac
@@ -711,8 +705,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim err As New PocketPC.Intersoft.Errors.CErrorDesc
-
             ReDim Me.m_Columnas(CampoIndex.c_OBSERVACIONES + 1)
 
             'campo   pos    long  tipo          oblig   predet        alineac
@@ -789,8 +781,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Sub New()
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
-
-            Dim err As New PocketPC.Intersoft.Errors.CErrorDesc
 
             ReDim Me.m_Columnas(CampoIndex.c_OBSERVACIONES + 1)
 

@@ -129,7 +129,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     'Creamos las columnas de la tabla.
     Private Sub Inicializar(ByVal bMantenerIndice As Boolean, ByVal bCrearIndiceModelos As Boolean, ByVal iAnchoModelo As Integer)
-      Dim Err As New CErrorDesc
       Dim strDirIndices As String
 
       ' Layout in characters: code 0-17, family 18-24, name 25-54, ten price lists of 7 from 55 to

@@ -81,7 +81,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     'Creamos las columnas de la tabla.
     Private Sub Inicializar()
-      Dim Err As New CErrorDesc
 
       ReDim m_Columnas(5)
 

@@ -82,7 +82,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(28)
             ' Offsets are cumulative: each column starts where the previous one ends, e.g.
             ' c_RAZON_SOCIAL at 40 = 10 + 30. Widening or inserting a column means shifting every

@@ -48,7 +48,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(2)
             ' Two 18-character columns back to back, so each record spans 0 to 35, 36 characters.
             m_Columnas(CampoIndex.c_CODIGO_ALTERNATIVO) = New CFileColumn(CampoIndex.c_CODIGO_ALTERNATIVO, 0, 18, DbType.String, True, "", CFileColumn.eAlineacion.Derecha)

@@ -52,7 +52,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(7)
             ' Layout: customer 0-9, article 10-27, name 28-57, date 58-67, price 68-74, units
             ' 75-81, remarks 82-141. That gives 142 characters per record, so a width change

@@ -74,7 +74,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 
         Private Sub Inicializar()
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
 
 
             ReDim m_Columnas(6)

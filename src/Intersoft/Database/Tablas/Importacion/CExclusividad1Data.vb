@@ -56,7 +56,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(4)
             ' Type at 0 (1 char), code 1 at 1 (10), code 2 at 11 (18), alternative at 29 (18).
             ' That gives 47 characters per record.

@@ -54,7 +54,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(6)
             m_Columnas(CampoIndex.c_TIPO) = New CFileColumn(CampoIndex.c_TIPO, 0, 1, DbType.String, True, "1", CFileColumn.eAlineacion.Izquierda)
             m_Columnas(CampoIndex.c_CODIGO_1) = New CFileColumn(CampoIndex.c_CODIGO_1, 1, 10, DbType.String, True, "", CFileColumn.eAlineacion.Derecha)

@@ -77,7 +77,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' right-aligned.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(3)

@@ -66,7 +66,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' left-aligned.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_NOMBRE + 1)

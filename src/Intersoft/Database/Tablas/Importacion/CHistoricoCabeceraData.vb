@@ -73,7 +73,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' amount 31-38, three 5-wide discounts at 39, 44 and 49, and remarks 54-113.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_OBSERVACIONES + 1)

@@ -78,7 +78,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' three 7-wide unit counts at 83, 90 and 97, and line type 104.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_COD_TIPO_LINEA + 1)

@@ -69,7 +69,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' and tax code 26-27.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_COD_IMPUESTO_NOMBRE + 1)

@@ -69,7 +69,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(15) {}
             'Columnas

@@ -77,8 +77,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
         Private Sub Inicializar()
 
-            Dim Err As New CErrorDesc
-
             ReDim m_Columnas(14)
             ' Each column starts where the one before it ends. For example, column 4 starts at 21
             ' + 20 = 41, and the last column ends at 95 + 60 = 155. Changing a width means

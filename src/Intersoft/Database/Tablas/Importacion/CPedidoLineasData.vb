@@ -74,8 +74,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
         Private Sub Inicializar()
 
-            Dim Err As New CErrorDesc
-
             ReDim m_Columnas(11)
             ' Each start follows the previous end. For example, the price starts at 11 + 18 = 29,
             ' and the record ends at 74 + 1 = 75. Any width change shifts every later column.

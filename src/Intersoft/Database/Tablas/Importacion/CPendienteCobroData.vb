@@ -51,8 +51,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
         Private Sub Inicializar()
 
-            Dim Err As New CErrorDesc
-
             ' Each start follows the previous end. For example, the pending amount starts at 41 +
             ' 8 = 49, and the record ends at 49 + 8 = 57.
             ReDim m_Columnas(7)

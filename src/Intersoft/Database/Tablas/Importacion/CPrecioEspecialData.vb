@@ -49,8 +49,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
         Private Sub Inicializar()
 
-            Dim Err As New CErrorDesc
-
             ReDim m_Columnas(7)
             ' Column 0 is one character with default "1". Each start follows the previous end, and
             ' the record ends at 48 + 5 = 53.

@@ -56,7 +56,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 #Region " Metodos "
 
         Private Sub Inicializar()
-            Dim ed As New CErrorDesc
 
             'Creamos las columnas de la tabla
             ReDim m_Columnas(3)

@@ -53,7 +53,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(2) {}
             'Columnas
@@ -225,7 +224,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(13) {}
             'Columnas

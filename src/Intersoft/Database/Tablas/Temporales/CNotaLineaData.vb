@@ -127,8 +127,6 @@ Namespace Intersoft.Database.Tablas.Temporales
             ' of IDNota; for example, IDNota 15 appends "15".
             MyBase.New(Directorio, NombreFichero & IDNota, m_ExtensionFichero, False)
 
-            Dim mError As New CErrorDesc
-
             ' Entries 0 to 63 are filled, one for each CampoIndex member.
             ReDim m_Columnas(64)
 
