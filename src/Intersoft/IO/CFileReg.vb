@@ -335,7 +335,6 @@ Namespace Intersoft.IO
                 Handle = FileIO.CreateFile(Ruta, &H40000000, 0, _
                                            0, 3, &H80, 0)
                 Dim lFechaCreacion As Long, lFechaAcceso As Long, lFechaEscritura As Long
-                Dim _handle As IntPtr, _ReturnValue As IntPtr
 
                 If (eTipo And eFechaFile.eFechaCreacion) = eFechaFile.eFechaCreacion Then
 
@@ -343,9 +342,6 @@ Namespace Intersoft.IO
                     FechaCreacion = dtFecha
                     lFechaAcceso = FechaAcceso.ToFileTime
                     lFechaEscritura = FechaEscritura.ToFileTime
-
-                    _handle = New IntPtr(Handle)
-                    _ReturnValue = _handle
 
                     Time.SetFileTime(Handle, lFechaCreacion, lFechaAcceso, lFechaEscritura)
                 End If
@@ -357,9 +353,6 @@ Namespace Intersoft.IO
                     FechaAcceso = dtFecha
                     lFechaEscritura = FechaEscritura.ToFileTime
 
-                    _handle = New IntPtr(Handle)
-                    _ReturnValue = _handle
-
                     Time.SetFileTime(Handle, lFechaCreacion, lFechaAcceso, lFechaEscritura)
                 End If
 
@@ -368,9 +361,6 @@ Namespace Intersoft.IO
                     lFechaCreacion = FechaCreacion.ToFileTime
                     lFechaAcceso = FechaAcceso.ToFileTime
                     lFechaEscritura = dtFecha.ToFileTime
-
-                    _handle = New IntPtr(Handle)
-                    _ReturnValue = _handle
 
                     Time.SetFileTime(Handle, lFechaCreacion, lFechaAcceso, lFechaEscritura)
                 End If
@@ -729,7 +719,7 @@ Namespace Intersoft.IO
         ''' </remarks>
         ''' ----------------------------------------------------------------------------
         Public Function BusquedaSecuencial(ByVal objBusqueda As Database.Busqueda.IBusqueda, ByRef TextoEncontrado As String, Optional ByRef PosRegistro As Integer = 0, Optional ByRef Encontrado As Boolean = False, Optional ByVal BusquedaAscendente As Boolean = True) As IErrorDesc
-            Dim Buffer As String, RegBuffer() As Byte
+            Dim Buffer As String
             Dim objError As New CErrorDesc
             Dim cstrErrSource As String = "CFileReg::BusquedaSequencial(objBusqueda, " & _
                                            CStr(PosRegistro) & ", " & _
@@ -747,8 +737,6 @@ Namespace Intersoft.IO
                     PosRegistro = -1
                     Return objError
                 End If
-
-                ReDim RegBuffer(TamanoReg)
 
                 If m_NumRegs < 0 Then
                     Ini = 0
@@ -811,7 +799,7 @@ Namespace Intersoft.IO
         ''' <para>El reg buscado se ha de pasar debidamente formateado</para>
         ''' </remarks>
         Public Function BusquedaDicotomica(ByVal objBusqueda As Database.Busqueda.IBusqueda, ByRef Texto As String, ByRef PosRegistro As Integer, ByRef Encontrado As Boolean) As IErrorDesc
-            Dim posActual As Integer, RegBuffer() As Byte
+            Dim posActual As Integer
             Dim objError As New CErrorDesc
             Dim cstrErrSource As String = "CFileReg::BusquedaDicotomica(objBusqueda, " & _
                                            CStr(PosRegistro) & ", " & _
@@ -828,8 +816,6 @@ Namespace Intersoft.IO
                     Encontrado = False
                     Return objError
                 End If
-
-                ReDim RegBuffer(m_TamanoReg)
 
                 lPos = 0
                 hPos = m_NumRegs - 1

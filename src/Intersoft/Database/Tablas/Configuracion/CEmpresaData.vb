@@ -80,11 +80,9 @@ Public Class CEmpresaData
 
     Public Shared ReadOnly Property DatosPath(ByVal Campo As CampoIndex) As String
         Get
-            Dim str As String
             ' Fixed-width columns are padded to their width, so the value is trimmed before it is
             ' used as a path.
-            str = CStr(m_drEmpresa.Value(Campo))
-            Return str.Trim
+            Return CStr(m_drEmpresa.Value(Campo)).Trim
         End Get
     End Property
     ' Función para formatear un precio
@@ -92,7 +90,6 @@ Public Class CEmpresaData
         Dim sDecimal As Char = _
                 CChar(System.Globalization.CultureInfo.CurrentUICulture. _
                             NumberFormat.CurrencyDecimalSeparator)
-        Dim sRet As String
         Dim iCntDecimales As Integer
 
         Dim sFormat As String
@@ -110,9 +107,7 @@ Public Class CEmpresaData
             Next
         End If
 
-        sRet = Importe.ToString(sFormat)
-
-        Return sRet
+        Return Importe.ToString(sFormat)
     End Function
 
     '---------------------------------------------------------------------------
@@ -122,8 +117,7 @@ Public Class CEmpresaData
         Get
             ' Val reads the leading number and yields 0 for blank or non-numeric text, so a bad
             ' field gives zero decimals rather than an error.
-            Dim value As Integer = CInt(Val(CStr(m_drEmpresa.Value(CampoIndex.c_NUM_DECIMALES_1))))
-            Return value
+            Return CInt(Val(CStr(m_drEmpresa.Value(CampoIndex.c_NUM_DECIMALES_1))))
         End Get
     End Property
     '---------------------------------------------------------------------------
@@ -137,9 +131,7 @@ Public Class CEmpresaData
 
     Public Shared ReadOnly Property Directorio() As String
         Get
-            Dim myPath As String
-            myPath = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_APP)
-            Return myPath
+            Return CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_APP)
         End Get
     End Property
 

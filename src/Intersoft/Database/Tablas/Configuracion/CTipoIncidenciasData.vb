@@ -33,16 +33,12 @@ Public Class CTipoIncidenciasData
 #Region "Propiedades y Metodos de Clase Estatica"
     Public Shared ReadOnly Property Directorio() As String
         Get
-            Dim strDirectorio As String = _
-                                CTablasConfiguracion.Dir
-            Return strDirectorio
+            Return CTablasConfiguracion.Dir
         End Get
     End Property
     Public Shared ReadOnly Property NombreFichero() As String
         Get
-            Dim strNombreFichero As String = _
-                CConfigDir.NombreFichero(m_NombreFichero, False)
-            Return strNombreFichero
+            Return CConfigDir.NombreFichero(m_NombreFichero, False)
         End Get
     End Property
 #End Region

@@ -59,17 +59,13 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     Public Shared ReadOnly Property Directorio() As String
       Get
-        Dim Ruta As String
-        Ruta = CTablasImportacion.Dir
-        Return Ruta
+        Return CTablasImportacion.Dir
       End Get
     End Property
 
     Public Shared ReadOnly Property NombreFichero() As String
       Get
-        Dim strFich As String
-        strFich = CConfigDir.NombreFichero(m_NombreFichero, False)
-        Return strFich
+        Return CConfigDir.NombreFichero(m_NombreFichero, False)
       End Get
     End Property
 

@@ -190,7 +190,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         Public Function AnadirCliente(ByRef dr As CFileRow) As Errors.IErrorDesc
             Dim Ret As New Errors.CErrorDesc
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
-            Dim str As String = dr.ToString()
             Ret = InsertarOrdenado(dr, m_BusquedaCodigo)
             If Ret.IsError Then
                 AnadirCliente = Ret

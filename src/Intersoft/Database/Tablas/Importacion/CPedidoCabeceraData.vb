@@ -42,9 +42,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property Directorio() As String
             Get
     
-                Dim sDir As String = CTablasImportacion.Dir
-      
-                Return sDir
+                Return CTablasImportacion.Dir
     
             End Get
         End Property
@@ -53,9 +51,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property NombreFichero() As String
             Get
 
-                Dim Ret As String = CConfigDir.NombreFichero(m_NombreFichero, False)
-
-                Return ret
+                Return CConfigDir.NombreFichero(m_NombreFichero, False)
             End Get
         End Property
 

@@ -39,9 +39,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property Directorio() As String
             Get
 
-                Dim sDir As String = CTablasImportacion.Dir
-
-                Return sDir
+                Return CTablasImportacion.Dir
 
             End Get
         End Property
@@ -50,9 +48,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property NombreFichero() As String
             Get
 
-                Dim ret As String = CConfigDir.NombreFichero(m_NombreFichero, False)
-
-                Return ret
+                Return CConfigDir.NombreFichero(m_NombreFichero, False)
             End Get
         End Property
 

@@ -365,8 +365,6 @@ Namespace Intersoft.Database.Tablas.Importacion
                 drNew.Value(CampoIndex.c_TIPO_LINEA6) = "0"
                 drNew.Value(CampoIndex.c_TEXTO_LINEA6) = ""
 
-                Dim strRegistro As String = drNew.ToString
-
                 ' The key is read back from the row, so the search value always agrees with the
                 ' stored code.
                 m_BusquedaCodigo.Valor = drNew.Value(CampoIndex.c_COD_CLIENTE)
@@ -392,8 +390,6 @@ Namespace Intersoft.Database.Tablas.Importacion
                 drNew.Value(CampoIndex.c_TEXTO_LINEA5) = ""
                 drNew.Value(CampoIndex.c_TIPO_LINEA6) = "0"
                 drNew.Value(CampoIndex.c_TEXTO_LINEA6) = ""
-
-                strRegistro = drNew.ToString
 
                 m_BusquedaCodigo.Valor = drNew.Value(CampoIndex.c_COD_CLIENTE)
                 lError = InsertarOrdenado(drNew, m_BusquedaCodigo, False)
