@@ -752,7 +752,7 @@ Namespace Intersoft.IO
                         If objError.IsError Then Return objError
 
                         If objBusqueda.Comparar(Buffer) = 0 Then
-                            PosRegistro = CInt(i)
+                            PosRegistro = i
                             TextoEncontrado = Buffer
                             Encontrado = True
                             Return objError
@@ -763,7 +763,7 @@ Namespace Intersoft.IO
                         objError = LeerRegistro(i, Buffer)
                         If objError.IsError Then Return objError
                         If objBusqueda.Comparar(Buffer) = 0 Then
-                            PosRegistro = CInt(i)
+                            PosRegistro = i
                             TextoEncontrado = Buffer
                             Encontrado = True
                             Return objError
@@ -826,7 +826,7 @@ Namespace Intersoft.IO
                     objError = Me.LeerRegistro(posActual, cReg)
                     If objError.IsError Then Return objError
                     If objBusqueda.Comparar(cReg) = 0 Then
-                        PosRegistro = CInt(posActual)
+                        PosRegistro = posActual
                         Texto = cReg
                         Encontrado = True
                         Return objError
@@ -837,7 +837,7 @@ Namespace Intersoft.IO
                     End If
                 Loop
 
-                PosRegistro = CInt(posActual)
+                PosRegistro = posActual
                 Texto = cReg
                 Encontrado = False
             Catch ex As Exception

@@ -239,7 +239,7 @@ Public Class CEmpresaData
         Dim dr As CFileRow
         Dim error1 As New CErrorDesc
         Dim strNameSub As String = _
-        CType(GetType(CContadorData), System.Reflection.MemberInfo).Name _
+        GetType(CContadorData).Name _
         & "::Inicializado()"
         Try
 

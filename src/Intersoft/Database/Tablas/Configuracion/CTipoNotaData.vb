@@ -104,7 +104,7 @@ Public Class CTipoNotaData
 
             CodTipoNota = CStr(drTipoNota.Value(CampoIndex.c_CODIGO))
             ' Code 8 counts both as indirect and as an order.
-            EsIndirecto = CStr(CodTipoNota) = "4" Or CStr(CodTipoNota) = "8"
+            EsIndirecto = CodTipoNota = "4" Or CodTipoNota = "8"
         End Get
     End Property
     Public Shared ReadOnly Property EsPedido(ByVal drTipoNota As CFileRow) As Boolean
@@ -113,8 +113,8 @@ Public Class CTipoNotaData
 
             CodTipoNota = CStr(drTipoNota.Value(CampoIndex.c_CODIGO))
             ' Codes 5 to 8 are orders.
-            EsPedido = CStr(CodTipoNota) = "5" Or CStr(CodTipoNota) = "6" _
-                                        Or CStr(CodTipoNota) = "7" Or CStr(CodTipoNota) = "8"
+            EsPedido = CodTipoNota = "5" Or CodTipoNota = "6" _
+                                        Or CodTipoNota = "7" Or CodTipoNota = "8"
         End Get
     End Property
     Public Sub New()

@@ -232,7 +232,7 @@ Namespace Intersoft.Database.Tablas.Importacion
           dr.Value(CampoIndex.c_IMPRIMIR) = "D"
 
           ' The insert key is taken from the row's own code so the row lands in code order.
-          m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_CODIGO))
+          m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
           Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, False)
           If Err.MsgBoxError Then Return Err
         Next i

@@ -122,7 +122,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         dr.Value(CampoIndex.c_UNIDADES_2) = 20D
         dr.Value(CampoIndex.c_UNIDADES_3) = 30D
 
-        m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_COD_ARTICULO))
+        m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_COD_ARTICULO)
         Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, True)
         If Err.MsgBoxError Then Return Err
 
@@ -133,7 +133,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         dr.Value(CampoIndex.c_UNIDADES_2) = 20D
         dr.Value(CampoIndex.c_UNIDADES_3) = 30D
 
-        m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_COD_ARTICULO))
+        m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_COD_ARTICULO)
         Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, True)
         If Err.MsgBoxError Then Return Err
 

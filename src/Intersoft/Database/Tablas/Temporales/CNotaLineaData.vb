@@ -211,7 +211,7 @@ Namespace Intersoft.Database.Tablas.Temporales
             m_DBIndex(0) = New CClusteredIndex(Me)
 
             ' Lookups by note go through the first column, which holds the note ID.
-            m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CInt(CampoIndex.c_IDNOTA)))
+            m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CampoIndex.c_IDNOTA))
 
         End Sub
 
