@@ -33,7 +33,7 @@ Public Class CIVAData
     Public Sub New()
         MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
 
-        Dim Llamador As CErrorDesc = New CErrorDesc
+        Dim Err As CErrorDesc = New CErrorDesc
 
         Dim pos As Integer = 0
         ReDim m_Columnas(3)
@@ -57,28 +57,28 @@ Public Class CIVAData
         ' The default rates are written only when the file is absent, so an existing file is never
         ' overwritten. A failed creation throws from the constructor.
         If (Not System.IO.File.Exists(Me.Ruta)) Then
-            Llamador = Me.Inicializado()
-            If (Llamador.IsError) Then
-                Throw New Exception(Llamador.ToString)
+            Err = Me.Inicializado()
+            If (Err.IsError) Then
+                Throw New Exception(Err.ToString)
             End If
         End If
     End Sub
 
 
     Public Function Inicializado() As IErrorDesc
-        Dim Llamador As CErrorDesc = New CErrorDesc
+        Dim Err As CErrorDesc = New CErrorDesc
         Dim strFuncion As String = GetType(CContadorData).Name & "::Inicializado()"
         Dim dr As CFileRow
 
         Try
-            Llamador = Me.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
-            If Llamador.IsError Then Return Llamador
+            Err = Me.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If Err.IsError Then Return Err
 
             ' The same row object is refilled for all five default entries.
-            Llamador = Me.CrearFileRow(dr)
-            If Llamador.IsError Then
+            Err = Me.CrearFileRow(dr)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
 
             ' Primer registro
@@ -88,57 +88,57 @@ Public Class CIVAData
             ' The search value must match the row's code before each sorted insert, or the row
             ' lands in the wrong position.
             m_BusquedaCodigo.Valor = dr(CampoIndex.c_CODIGO)
-            Llamador = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
-            If Llamador.IsError Then
+            Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
             dr(CampoIndex.c_CODIGO) = "2"
             dr(CampoIndex.c_IVA_IGIC) = 7D
             dr(CampoIndex.c_RE) = 1D
             m_BusquedaCodigo.Valor = dr(CampoIndex.c_CODIGO)
-            Llamador = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
-            If Llamador.IsError Then
+            Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
             dr(CampoIndex.c_CODIGO) = "3"
             dr(CampoIndex.c_IVA_IGIC) = 16D
             dr(CampoIndex.c_RE) = 4D
             m_BusquedaCodigo.Valor = dr(CampoIndex.c_CODIGO)
-            Llamador = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
-            If Llamador.IsError Then
+            Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
             dr(CampoIndex.c_CODIGO) = "4"             ' Excento
             dr(CampoIndex.c_IVA_IGIC) = 0D
             dr(CampoIndex.c_RE) = 0D
             m_BusquedaCodigo.Valor = dr(CampoIndex.c_CODIGO)
-            Llamador = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
-            If Llamador.IsError Then
+            Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
             dr(CampoIndex.c_CODIGO) = "5"             ' Excento
             dr(CampoIndex.c_IVA_IGIC) = 0D
             dr(CampoIndex.c_RE) = 0D
             m_BusquedaCodigo.Valor = dr(CampoIndex.c_CODIGO)
-            Llamador = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
-            If Llamador.IsError Then
+            Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return Llamador
+                Return Err
             End If
 
         Catch ex As Exception
-            ' Exceptions are not rethrown. They are returned in Llamador, so callers must check
+            ' Exceptions are not rethrown. They are returned in Err, so callers must check
             ' IsError.
-            Llamador.Publish(ex, strFuncion)
+            Err.Publish(ex, strFuncion)
         Finally
             ' The file is closed on every path, including after an exception.
             Me.CerrarFichero()
         End Try
-        Return Llamador
+        Return Err
     End Function
 
 
@@ -147,27 +147,27 @@ Public Class CIVAData
     ''' opened and closed around this one search.
     ''' </summary>
     Public Function BuscarPorCodigo(ByVal Codigo As String, ByRef dr As CFileRow, Optional ByVal bAbrirFichero As Boolean = False) As IErrorDesc
-        Dim Llamador As New CErrorDesc
+        Dim Err As New CErrorDesc
 
         Dim strFuncion As String
         strFuncion = "CConfigData::BuscarPorCodigo('" & Codigo & "')"
 
         Try
             If bAbrirFichero Then
-                Llamador = Me.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
-                If Llamador.IsError Then Return Llamador
+                Err = Me.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+                If Err.IsError Then Return Err
             End If
 
             m_BusquedaCodigo.Valor = Codigo
             ' The binary search relies on records being ordered by code, which Inicializado keeps
             ' by inserting through InsertarOrdenado.
-            Llamador = BusquedaDicotomica(m_BusquedaCodigo, dr)
+            Err = BusquedaDicotomica(m_BusquedaCodigo, dr)
         Catch ex As Exception
-            Llamador.Publish(ex, strFuncion)
+            Err.Publish(ex, strFuncion)
         Finally
             If bAbrirFichero Then CerrarFichero()
         End Try
-        Return Llamador
+        Return Err
     End Function
 
     ' Objeto para realizar la búsqueda dicotómica
