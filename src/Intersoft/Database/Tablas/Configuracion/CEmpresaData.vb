@@ -161,7 +161,7 @@ Public Class CEmpresaData
 #Region "Constructors"
     Public Sub New()
         MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
 
         'Inicializamos columnas del DataSet
         ReDim m_Columnas(13)
@@ -220,9 +220,9 @@ Public Class CEmpresaData
         ' Only an absent file is seeded, and a seeding error aborts construction with an
         ' exception.
         If Not System.IO.File.Exists(Me.Ruta) Then
-            error1 = CType(Inicializado(), CErrorDesc)
-            If error1.IsError Then
-                Throw New Exception(error1.ToString)
+            Err = CType(Inicializado(), CErrorDesc)
+            If Err.IsError Then
+                Throw New Exception(Err.ToString)
             End If
         End If
     End Sub
@@ -237,18 +237,18 @@ Public Class CEmpresaData
         ' IGIC off and route on. It does not set Empresa, so the shared accessors stay unusable
         ' until a row is assigned there.
         Dim dr As CFileRow
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
         Dim strNameSub As String = _
         GetType(CContadorData).Name _
         & "::Inicializado()"
         Try
 
-            error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
-            If error1.IsError Then Return error1
-            error1 = CType(CrearFileRow(dr), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
+            If Err.IsError Then Return Err
+            Err = CType(CrearFileRow(dr), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
             'Meter tralero de datos 
             dr.Value(CampoIndex.c_CODIGO) = "01"
@@ -262,17 +262,17 @@ Public Class CEmpresaData
             dr.Value(CampoIndex.c_RUTA) = "S"
 
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
         Catch ex As Exception
-            error1.Publish(ex, strNameSub)
+            Err.Publish(ex, strNameSub)
         Finally
             Me.CerrarFichero()
         End Try
-        Return error1
+        Return Err
     End Function
     '--------------------------------------------------------------------------
     ' Metodo que busca un registro sobre la tabla
@@ -284,26 +284,26 @@ Public Class CEmpresaData
     Public Function BuscarPorCodigo(ByVal Codigo As String, _
                                     ByRef dr As CFileRow, _
                                     Optional ByVal bAbrirFichero As Boolean = False) As IErrorDesc
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
         Dim strNameSub As String = "CFormaPagoData::BuscarPorCodigo('" & Codigo & "')"
         Try
             ' With bAbrirFichero False the caller must already have the file open. The file is
             ' closed here only when this call opened it.
             If bAbrirFichero Then
-                error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
-                If error1.IsError Then Return error1
+                Err = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
+                If Err.IsError Then Return Err
             End If
             m_BusquedaCodigo.Valor = Codigo
             ' The binary search needs the file sorted by code. The row found is not stored in
             ' Empresa by this call.
-            error1 = CType(BusquedaDicotomica(m_BusquedaCodigo, dr), CErrorDesc)
+            Err = CType(BusquedaDicotomica(m_BusquedaCodigo, dr), CErrorDesc)
 
         Catch ex As Exception
-            error1.Publish(ex, strNameSub)
+            Err.Publish(ex, strNameSub)
         Finally
             If bAbrirFichero Then Me.CerrarFichero()
         End Try
-        Return error1
+        Return Err
     End Function
 #End Region
 

@@ -56,7 +56,7 @@ Public Class CTipoIncidenciasData
         ' The base constructor gets the shared Directorio and NombreFichero because instance
         ' members cannot be used before it runs.
         MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
         'Inicializamos columnas del DataSet
         ReDim m_Columnas(2)
         ' The code takes the first two characters and the description starts right after it at
@@ -83,9 +83,9 @@ Public Class CTipoIncidenciasData
         ' Only an absent file is seeded, so an existing file is left untouched even when empty. A
         ' seeding error aborts construction with an exception.
         If Not System.IO.File.Exists(Me.Ruta) Then
-            error1 = CType(Inicializado(), CErrorDesc)
-            If error1.IsError Then
-                Throw New Exception(error1.ToString)
+            Err = CType(Inicializado(), CErrorDesc)
+            If Err.IsError Then
+                Throw New Exception(Err.ToString)
             End If
         End If
     End Sub
@@ -100,18 +100,18 @@ Public Class CTipoIncidenciasData
         ' same row object for each record. The first failing step stops seeding and returns its
         ' error, and exceptions are published into the returned error.
         Dim dr As CFileRow
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
         Dim strNameSub As String = _
         GetType(CContadorData).Name _
         & "::Inicializado()"
 
         Try
-            error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
-            If error1.IsError Then Return error1
-            error1 = CType(CrearFileRow(dr), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
+            If Err.IsError Then Return Err
+            Err = CType(CrearFileRow(dr), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
             'Meter tralero de datos 
             dr.Value(CampoIndex.c_CODIGO) = "01"
@@ -122,58 +122,58 @@ Public Class CTipoIncidenciasData
             ' order.
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
 
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
 
             dr.Value(CampoIndex.c_CODIGO) = "02"
             dr.Value(CampoIndex.c_DESCRIPCION) = CIdiomaData.TRANS("No Compra")
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
 
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
 
             dr.Value(CampoIndex.c_CODIGO) = "03"
             dr.Value(CampoIndex.c_DESCRIPCION) = CIdiomaData.TRANS("Ausente")
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
 
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
 
             dr.Value(CampoIndex.c_CODIGO) = "04"
             dr.Value(CampoIndex.c_DESCRIPCION) = CIdiomaData.TRANS("Lleno")
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
 
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
 
             dr.Value(CampoIndex.c_CODIGO) = "05"
             dr.Value(CampoIndex.c_DESCRIPCION) = CIdiomaData.TRANS("Ocupado")
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
 
-            error1 = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
-            If error1.IsError Then
+            Err = CType(InsertarOrdenado(dr, m_BusquedaCodigo, False), CErrorDesc)
+            If Err.IsError Then
                 Me.CerrarFichero()
-                Return error1
+                Return Err
             End If
 
         Catch ex As Exception
-            error1.Publish(ex, strNameSub)
+            Err.Publish(ex, strNameSub)
         Finally
             Me.CerrarFichero()
         End Try
-        Return error1
+        Return Err
     End Function
     '--------------------------------------------------------------------------
     ' Metodo que busca un registro sobre la tabla
@@ -185,26 +185,26 @@ Public Class CTipoIncidenciasData
     Public Function BuscarPorCodigo(ByVal Codigo As String, _
                 ByRef dr As CFileRow, _
                 Optional ByVal bAbrirFichero As Boolean = False) As IErrorDesc
-        Dim error1 As New CErrorDesc
+        Dim Err As New CErrorDesc
         Dim strNameSub As String = "CFormaPagoData::BuscarPorCodigo('" & Codigo & "')"
         Try
             ' With bAbrirFichero False the caller must already have the file open. The file is
             ' closed here only when this call opened it.
             If bAbrirFichero Then
-                error1 = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
-                If error1.IsError Then Return error1
+                Err = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
+                If Err.IsError Then Return Err
             End If
             m_BusquedaCodigo.Valor = Codigo
             ' The binary search relies on the file staying sorted by code, which InsertarOrdenado
             ' maintains.
-            error1 = CType(BusquedaDicotomica(m_BusquedaCodigo, dr), CErrorDesc)
+            Err = CType(BusquedaDicotomica(m_BusquedaCodigo, dr), CErrorDesc)
 
         Catch ex As Exception
-            error1.Publish(ex, strNameSub)
+            Err.Publish(ex, strNameSub)
         Finally
             If bAbrirFichero Then Me.CerrarFichero()
         End Try
-        Return error1
+        Return Err
     End Function
 #End Region
 
