@@ -284,8 +284,7 @@ Public Class COrderedIndex
             ' reg is filled only when the data file is closed. If it is open, only the index
             ' lookup runs and reg is left as it was.
             If Not Me.m_objFileDatos.EstaAbierto Then
-                ' Column 1 is c_POSICION.
-                Err = LeerRegistroDatos(reg, CInt(dr.Value(1)))
+                Err = LeerRegistroDatos(reg, CInt(dr.Value(CampoIndex.c_POSICION)))
             End If
         Catch ex As Exception
             Err.Publish(ex)
@@ -304,7 +303,7 @@ Public Class COrderedIndex
             End If
 
             If Not Me.m_objFileDatos.EstaAbierto Then
-                Err = LeerRegistroDatos(reg, CInt(dr.Value(1)))
+                Err = LeerRegistroDatos(reg, CInt(dr.Value(CampoIndex.c_POSICION)))
             End If
 
 
@@ -325,7 +324,7 @@ Public Class COrderedIndex
             End If
 
             If Not Me.m_objFileDatos.EstaAbierto Then
-                Err = LeerRegistroDatos(reg, CInt(dr.Value(1)))
+                Err = LeerRegistroDatos(reg, CInt(dr.Value(CampoIndex.c_POSICION)))
             End If
         Catch ex As Exception
             Err.Publish(ex)
@@ -344,7 +343,7 @@ Public Class COrderedIndex
             End If
 
             If Not Me.m_objFileDatos.EstaAbierto Then
-                Err = LeerRegistroDatos(reg, CInt(dr.Value(1)))
+                Err = LeerRegistroDatos(reg, CInt(dr.Value(CampoIndex.c_POSICION)))
             End If
         Catch ex As Exception
             Err.Publish(ex)
@@ -383,7 +382,7 @@ Public Class COrderedIndex
             End If
 
             For Each dr In drs
-                Err = LeerRegistroDatos(drReg, CInt(dr.Value(1)))
+                Err = LeerRegistroDatos(drReg, CInt(dr.Value(CampoIndex.c_POSICION)))
                 If Err.IsError Then
                     Return Err
                 End If

@@ -242,17 +242,17 @@ Namespace Intersoft.Database.Tablas.Configuracion
             ' Record layout: code at 0 (2 chars), description at 2 (20), counter at 22 (6), series
             ' at 28 (3). This gives 31 characters of data per record.
             ReDim Me.m_Columnas(4)
-            Me.m_Columnas(CampoIndex.c_CODIGO) = New Database.CFileColumn(0, 0, 2, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
-            Me.m_Columnas(CampoIndex.c_DESC) = New Database.CFileColumn(1, 2, 20, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
+            Me.m_Columnas(CampoIndex.c_CODIGO) = New Database.CFileColumn(CampoIndex.c_CODIGO, 0, 2, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
+            Me.m_Columnas(CampoIndex.c_DESC) = New Database.CFileColumn(CampoIndex.c_DESC, 2, 20, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
             ' Six positions for the counter. This is why GetValor wraps after 999999.
-            Me.m_Columnas(CampoIndex.c_CONTADOR) = New Database.CFileColumn(2, 22, 6, DbType.Int32, True, "", CFileColumn.eAlineacion.Izquierda)
-            Me.m_Columnas(CampoIndex.c_SERIE) = New Database.CFileColumn(3, 28, 3, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
+            Me.m_Columnas(CampoIndex.c_CONTADOR) = New Database.CFileColumn(CampoIndex.c_CONTADOR, 22, 6, DbType.Int32, True, "", CFileColumn.eAlineacion.Izquierda)
+            Me.m_Columnas(CampoIndex.c_SERIE) = New Database.CFileColumn(CampoIndex.c_SERIE, 28, 3, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
 
             ' Must run after every column is defined, because the record size is derived from
             ' them.
             Me.TamanoRegistro(m_TamanoReg)
 
-            ReDim Me.m_DBIndex(2 - 1)
+            ReDim Me.m_DBIndex(1)
             Me.m_DBIndex(0) = New Database.CClusteredIndex(Me)
 
             ' Built after the columns exist, because it binds to the c_CODIGO column.
@@ -321,7 +321,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
                     ValorFormateado = FormatContador(Valor, "")
                 Else
                     'El contador sí existe, le suma uno
-                    Valor = dr(2)
+                    Valor = dr(CampoIndex.c_CONTADOR)
                     ' The column holds only six digits, so the sequence restarts at 1 instead of
                     ' going to 1000000.
                     If Valor = 999999 Then
@@ -329,7 +329,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
                     Else
                         Valor = Valor + 1
                     End If
-                    ValorFormateado = FormatContador(Valor, dr(3))
+                    ValorFormateado = FormatContador(Valor, dr(CampoIndex.c_SERIE))
                 End If
                 ContadorData.CerrarFichero()
             Catch Ex As Exception
@@ -364,17 +364,17 @@ Namespace Intersoft.Database.Tablas.Configuracion
                     'El contador no existe, lo crea
                     Err = ContadorData.CrearFileRow(dr)
                     If Err.IsError Then ContadorData.CerrarFichero() : Return Err
-                    dr.Value(0) = GetCodigo(Contador)
-                    dr.Value(1) = GetDescripcion(Contador)
-                    dr.Value(2) = 0
-                    dr.Value(3) = ""
+                    dr.Value(CampoIndex.c_CODIGO) = GetCodigo(Contador)
+                    dr.Value(CampoIndex.c_DESC) = GetDescripcion(Contador)
+                    dr.Value(CampoIndex.c_CONTADOR) = 0
+                    dr.Value(CampoIndex.c_SERIE) = ""
                     ' The key must hold the new code so the ordered insert places the record where
                     ' the binary search expects it.
-                    ContadorData.ObjetoBusquedaDicotomica.Valor = dr(0)
+                    ContadorData.ObjetoBusquedaDicotomica.Valor = dr(CampoIndex.c_CODIGO)
                     Err = ContadorData.InsertarOrdenado(dr, ContadorData.ObjetoBusquedaDicotomica, False)
                     If Err.IsError Then ContadorData.CerrarFichero() : Return Err
                 Else
-                    dr.Value(2) = Valor
+                    dr.Value(CampoIndex.c_CONTADOR) = Valor
                     Err = ContadorData.Modificar(dr)
                     If Err.IsError Then ContadorData.CerrarFichero() : Return Err
                 End If

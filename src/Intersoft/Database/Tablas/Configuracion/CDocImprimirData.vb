@@ -250,8 +250,8 @@ Public Class CDocImprimirData
                 For Each CFR In drs
                     ' Values are trimmed because fixed-width fields are padded, so an all-blank
                     ' field counts as empty.
-                    fichero = CStr(CFR.Value(3)).Trim
-                    tmp = CStr(CFR.Value(2)).Trim
+                    fichero = CStr(CFR.Value(CampoIndex.c_FICHERO)).Trim
+                    tmp = CStr(CFR.Value(CampoIndex.c_IMPRESORA)).Trim
                     If fichero.Length > 0 And tmp.Length > 0 Then
                         bOk = True
                         Return oErr

@@ -392,7 +392,7 @@ Public Class CTipoNotaData
             ' Field 11 of the customer row picks the rule. "D" or "0" defer to the document type,
             ' "S" always shows prices and "N" never does. Any other value is read as a number
             ' whose bits mark the types without prices.
-            sValorado = CStr(drCliente.Value(11)).ToUpper
+            sValorado = CStr(drCliente.Value(Importacion.CClienteData.CampoIndex.c_VALORACION_NOTA)).ToUpper
             ' "0" is caught here, so the bit tests below never see a zero mask.
             If sValorado = "D" Or sValorado = "0" Then
                 oTipoNota = New CTipoNotaData

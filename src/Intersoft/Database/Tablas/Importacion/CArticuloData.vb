@@ -295,7 +295,7 @@ Namespace Intersoft.Database.Tablas.Importacion
       Dim RutaImgen As String
 
       ' Trim strips the padding of the fixed-width code column.
-      CodArt = CType(drArticulo.Value(0), String).Trim
+      CodArt = CType(drArticulo.Value(CampoIndex.c_CODIGO), String).Trim
       Dir = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES)
       RutaImgen = Dir & CEmpresaData.CodigoEmpresa & CodArt & ".jpg"
 
