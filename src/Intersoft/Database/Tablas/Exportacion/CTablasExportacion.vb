@@ -568,7 +568,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             ' The key width is taken from columns 0 and 1, which must stay NUM_NOTA (10) and
             ' COD_TIPO_NOTA (1), giving an 11-character prefix.
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_NUM_NOTA, m_Columnas(0).Ancho + m_Columnas(1).Ancho)
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_NUM_NOTA).Posicion, m_Columnas(0).Ancho + m_Columnas(1).Ancho)
 
         End Sub
 

@@ -105,12 +105,12 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_CODIGO_1) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' The key spans the first 25 characters (18 + 7), so article and code 1 are compared
             ' together and column 2 is left out. It reads the column widths, so it must come after
             ' the columns are defined.
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_CODIGO_1, m_Columnas(CampoIndex.c_CODIGO_1).Ancho + m_Columnas(CampoIndex.c_CODIGO_2).Ancho)
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_CODIGO_1).Posicion, m_Columnas(CampoIndex.c_CODIGO_1).Ancho + m_Columnas(CampoIndex.c_CODIGO_2).Ancho)
         End Sub
 
         Private Function Inicializado() As IErrorDesc
@@ -146,7 +146,7 @@ FinError:
             m_BusquedaCodigo.TextoABuscar = m_Columnas(CampoIndex.c_CODIGO_1).FormatToString(Codigo1) & m_Columnas(CampoIndex.c_CODIGO_2).FormatToString(Codigo2)
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_CODIGO_1).BuscarPrimero(m_BusquedaCodigo, dr)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarPrimero(m_BusquedaCodigo, dr)
 
             Return objError
         End Function

@@ -80,7 +80,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_CODIGO) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' Searches on the code column alone. Each call of BuscarPorCodigo overwrites its
             ' value, so all lookups on this instance share it.
@@ -128,7 +128,7 @@ FinError:
             m_BusquedaCodigo.Valor = CodFamilia
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_CODIGO).BuscarPrimero(m_BusquedaCodigo, dr)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarPrimero(m_BusquedaCodigo, dr)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

@@ -95,12 +95,12 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_COD_CLIENTE) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' The key is the first 21 characters (10 + 10 + 1). Client, note number and note type
             ' must stay next to each other at the start of the record, in this order, or the
             ' search text no longer matches the stored text.
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_COD_CLIENTE, m_Columnas(CampoIndex.c_COD_CLIENTE).Ancho + m_Columnas(CampoIndex.c_NUM_NOTA).Ancho + m_Columnas(CampoIndex.c_COD_TIPO_NOTA).Ancho)
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_COD_CLIENTE).Posicion, m_Columnas(CampoIndex.c_COD_CLIENTE).Ancho + m_Columnas(CampoIndex.c_NUM_NOTA).Ancho + m_Columnas(CampoIndex.c_COD_TIPO_NOTA).Ancho)
         End Sub
 
         ''' <summary>
@@ -281,7 +281,7 @@ FinError:
             BusquedaCodigoCliente.Valor = CodCliente
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_COD_CLIENTE).BuscarTodos(BusquedaCodigoCliente, drs)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarTodos(BusquedaCodigoCliente, drs)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

@@ -102,11 +102,11 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_NUM_NOTA) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' The key is the first 11 characters (10 + 1). The article is outside it, so all lines
             ' of one note share a single key.
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_NUM_NOTA, m_Columnas(CampoIndex.c_NUM_NOTA).Ancho + m_Columnas(CampoIndex.c_COD_TIPO_NOTA).Ancho)
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_NUM_NOTA).Posicion, m_Columnas(CampoIndex.c_NUM_NOTA).Ancho + m_Columnas(CampoIndex.c_COD_TIPO_NOTA).Ancho)
 
         End Sub
 
@@ -219,7 +219,7 @@ FinError:
               m_Columnas(CampoIndex.c_COD_TIPO_NOTA).StringToFormat(CodTipoNota, True)
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_NUM_NOTA).BuscarTodos(m_BusquedaCodigo, drs)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarTodos(m_BusquedaCodigo, drs)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

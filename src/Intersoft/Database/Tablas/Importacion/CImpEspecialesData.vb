@@ -85,7 +85,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_COD_ARTICULO) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' The key is the article column alone, so one article can have several rows, told
             ' apart by amount type.
@@ -179,7 +179,7 @@ FinError:
             m_BusquedaCodigo.Valor = CodArticulo
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_COD_ARTICULO).BuscarTodos(m_BusquedaCodigo, drs)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarTodos(m_BusquedaCodigo, drs)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

@@ -104,7 +104,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             m_DBIndex(0) = New CClusteredIndex(Me)
 
             'Cargar busquedas
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_TIPO, _
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_TIPO).Posicion, _
                                                   m_Columnas(CampoIndex.c_TIPO).Ancho + _
                                                   m_Columnas(CampoIndex.c_CODIGO_1).Ancho + _
                                                   m_Columnas(CampoIndex.c_CODIGO_2).Ancho)
