@@ -132,7 +132,7 @@ Public Class CDocImprimirData
     Public Function Inicializado() As Errors.IErrorDesc
 
         Dim oErr As New Errors.CErrorDesc
-        Dim tmpFr As CFileRow
+        Dim dr As CFileRow
         Dim sFuncion As String = GetType(CContadorData).Name & "::Inicializado()"
 
         Try
@@ -140,7 +140,7 @@ Public Class CDocImprimirData
             oErr = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If oErr.IsError Then Return oErr
 
-            oErr = CrearFileRow(tmpFr)
+            oErr = CrearFileRow(dr)
             If oErr.IsError Then
                 CerrarFichero()
                 Return oErr
@@ -148,8 +148,8 @@ Public Class CDocImprimirData
 
             ' The search key must hold the row's code before InsertarOrdenado, so the row lands in
             ' code order.
-            m_BusquedaCodigo.Valor = tmpFr.Value(CampoIndex.c_CODIGO)
-            oErr = InsertarOrdenado(tmpFr, m_BusquedaCodigo, False)
+            m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
+            oErr = InsertarOrdenado(dr, m_BusquedaCodigo, False)
 
         Catch ex As Exception
             oErr.Publish(ex, sFuncion)
@@ -245,14 +245,14 @@ Public Class CDocImprimirData
 
                 Dim CFR As CFileRow
                 Dim fichero As String
-                Dim tmp As String
+                Dim impresora As String
 
                 For Each CFR In drs
                     ' Values are trimmed because fixed-width fields are padded, so an all-blank
                     ' field counts as empty.
                     fichero = CStr(CFR.Value(CampoIndex.c_FICHERO)).Trim
-                    tmp = CStr(CFR.Value(CampoIndex.c_IMPRESORA)).Trim
-                    If fichero.Length > 0 And tmp.Length > 0 Then
+                    impresora = CStr(CFR.Value(CampoIndex.c_IMPRESORA)).Trim
+                    If fichero.Length > 0 And impresora.Length > 0 Then
                         bOk = True
                         Return oErr
                     End If
@@ -274,7 +274,7 @@ Public Class CDocImprimirData
     ''' </summary>
     Public Shared Function GrabarDocumento(ByVal Tipo As eTipoDocumento, ByVal Descripcion As String, ByVal Impresora As String, ByVal Fichero As String) As Errors.IErrorDesc
         Dim df As PocketPC.Intersoft.Database.Tablas.Configuracion.CDocImprimirData
-        Dim tmpFr As CFileRow
+        Dim dr As CFileRow
         Dim oErr As New Errors.CErrorDesc
         Dim sFuncion As String = "CDocImprimirData::GrabarDocumento"
         Try
@@ -282,18 +282,18 @@ Public Class CDocImprimirData
             df = New PocketPC.Intersoft.Database.Tablas.Configuracion.CDocImprimirData
             oErr = df.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If oErr.IsError Then Return oErr
-            oErr = df.CrearFileRow(tmpFr)
+            oErr = df.CrearFileRow(dr)
             If oErr.IsError Then Return oErr
 
-            tmpFr.Value(CampoIndex.c_CODIGO) = GetCodigoDocPorTipo(Tipo)
-            tmpFr.Value(CampoIndex.c_DESCRIPCION) = Descripcion
-            tmpFr.Value(CampoIndex.c_IMPRESORA) = Impresora
-            tmpFr.Value(CampoIndex.c_FICHERO) = Fichero
-            tmpFr.Value(CampoIndex.c_RESERVADO) = ""
+            dr.Value(CampoIndex.c_CODIGO) = GetCodigoDocPorTipo(Tipo)
+            dr.Value(CampoIndex.c_DESCRIPCION) = Descripcion
+            dr.Value(CampoIndex.c_IMPRESORA) = Impresora
+            dr.Value(CampoIndex.c_FICHERO) = Fichero
+            dr.Value(CampoIndex.c_RESERVADO) = ""
 
             ' The search key is the same code as the row, so the insert stays in code order.
             df.m_BusquedaCodigo.Valor = GetCodigoDocPorTipo(Tipo)
-            oErr = df.InsertarOrdenado(tmpFr, df.m_BusquedaCodigo, True)
+            oErr = df.InsertarOrdenado(dr, df.m_BusquedaCodigo, True)
             If oErr.IsError Then Return oErr
 
         Catch ex As Exception

@@ -132,16 +132,16 @@ Namespace Intersoft.Database.Tablas.Importacion
             Try
                 Dim col As CFileColumn
                 col = m_Columnas(CampoIndex.c_CODIGO)
-                Dim o As New CBusquedaCampo(col)
+                Dim objBusqueda As New CBusquedaCampo(col)
                 ' The route code goes through the code column's StringToFormat, so it is compared
                 ' in that column's stored form.
-                o.Valor = col.StringToFormat(CodRuta, True)
+                objBusqueda.Valor = col.StringToFormat(CodRuta, True)
 
                 ' bPrimero True gives the route's first record, False its last.
                 If bPrimero Then
-                    ed = m_DBIndex(0).BuscarPrimero(o, dr)
+                    ed = m_DBIndex(0).BuscarPrimero(objBusqueda, dr)
                 Else
-                    ed = m_DBIndex(0).BuscarUltimo(o, dr)
+                    ed = m_DBIndex(0).BuscarUltimo(objBusqueda, dr)
                 End If
 
             Catch ex As Exception
