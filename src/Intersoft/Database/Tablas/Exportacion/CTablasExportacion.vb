@@ -120,8 +120,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Shared Function AgregarGasto(ByVal Importe As Decimal, ByVal CodTipoGasto As String, ByVal Observaciones As String) As CErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "::AgregarGasto('"
-            Dim strFuncion As String = GetType(CGastoData).Name + MT + Importe.ToString() + "', '" + CodTipoGasto + "', '" + Observaciones + "')"
+            Dim strFuncion As String = GetType(CGastoData).Name + "::AgregarGasto('" + Importe.ToString() + "', '" + CodTipoGasto + "', '" + Observaciones + "')"
             Dim objGastoData As CGastoData
 
             Try

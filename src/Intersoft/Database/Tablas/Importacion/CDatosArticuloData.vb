@@ -114,8 +114,7 @@ Namespace Intersoft.Database.Tablas.Importacion
                                        ) As IErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "COfertaData::BuscarPorCodigo("
-            Dim strFuncion As String = MT + Cliente + ", " + Articulo + ")"
+            Dim strFuncion As String = "COfertaData::BuscarPorCodigo(" + Cliente + ", " + Articulo + ")"
 
             Try
 
@@ -147,8 +146,7 @@ Namespace Intersoft.Database.Tablas.Importacion
                                    ) As IErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "COfertaData::BuscarPorCodigo("
-            Dim strFuncion As String = MT + Cliente + ", " + Articulo + ")"
+            Dim strFuncion As String = "COfertaData::BuscarPorCodigo(" + Cliente + ", " + Articulo + ")"
 
             Try
 
