@@ -1,6 +1,3 @@
-Imports PocketPC.Intersoft.Database.TableInterface
-Imports PocketPC.Intersoft.Locales
-
 Namespace Intersoft.Database.Tablas.Configuracion
 ''' -----------------------------------------------------------------------------
 ''' Project	 : Preventa_ScanPocket

@@ -1,4 +1,3 @@
-Imports PocketPC.Intersoft.Database.Utils
 Imports PocketPC.Intersoft.Errors
 
 Namespace Intersoft.Database.Tablas.Configuracion

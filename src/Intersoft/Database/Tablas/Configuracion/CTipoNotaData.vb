@@ -1,7 +1,5 @@
-Imports PocketPC.Intersoft.Database.Excepciones
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.BsObjetos
 Imports PocketPC.Intersoft.Database
 Namespace Intersoft.Database.Tablas.Configuracion
 Public Class CTipoNotaData

@@ -6,11 +6,8 @@ Imports System.Data.OleDb
 
 Imports PocketPC.Intersoft.Text
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.File
-Imports PocketPC.Intersoft.Preventa.Sql92
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
-Imports PocketPC.Intersoft.Database.Tablas.Ventas
 Imports PocketPC.Intersoft.Database.Busqueda
 
 Namespace Intersoft.Database.Tablas.Importacion

@@ -1,6 +1,3 @@
-Imports PocketPC.Intersoft.Database.FileControl
-
-
 Namespace Intersoft.Database.Tablas.Importacion
 
     ''' <summary>

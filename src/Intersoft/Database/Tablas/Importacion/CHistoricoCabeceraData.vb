@@ -6,10 +6,7 @@ Imports System.IO
 Imports PocketPC.Intersoft
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database
-Imports PocketPC.Intersoft.Database.FileTable
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.View
-Imports PocketPC.Intersoft.Database.ViewCondition
 Imports PocketPC.Intersoft.Preventa.Config
 
 Namespace Intersoft.Database.Tablas.Importacion

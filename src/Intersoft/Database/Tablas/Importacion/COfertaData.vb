@@ -1,6 +1,5 @@
 Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.Indices
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Preventa.Config
 

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.Database.Tablas.Base
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Busqueda
 

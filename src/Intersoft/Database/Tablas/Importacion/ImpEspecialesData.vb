@@ -1,7 +1,6 @@
 Imports System.Text
 Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.Indices
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Preventa.Config
 
