@@ -93,8 +93,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
       m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CampoIndex.c_COD_ARTICULO))
 
-      If Not System.IO.File.Exists(Me.Ruta) Then Exit Sub
-
     End Sub
 
     Public Function Inicializado() As IErrorDesc
