@@ -1,7 +1,5 @@
-Imports PocketPC.Intersoft.Database.Excepciones
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.BsObjetos
 Imports PocketPC.Intersoft.Database
 Namespace Intersoft.Database.Tablas.Configuracion
 Public Class CTipoNotaData
@@ -104,7 +102,7 @@ Public Class CTipoNotaData
 
             CodTipoNota = CStr(drTipoNota.Value(CampoIndex.c_CODIGO))
             ' Code 8 counts both as indirect and as an order.
-            EsIndirecto = CStr(CodTipoNota) = "4" Or CStr(CodTipoNota) = "8"
+            EsIndirecto = CodTipoNota = "4" Or CodTipoNota = "8"
         End Get
     End Property
     Public Shared ReadOnly Property EsPedido(ByVal drTipoNota As CFileRow) As Boolean
@@ -113,8 +111,8 @@ Public Class CTipoNotaData
 
             CodTipoNota = CStr(drTipoNota.Value(CampoIndex.c_CODIGO))
             ' Codes 5 to 8 are orders.
-            EsPedido = CStr(CodTipoNota) = "5" Or CStr(CodTipoNota) = "6" _
-                                        Or CStr(CodTipoNota) = "7" Or CStr(CodTipoNota) = "8"
+            EsPedido = CodTipoNota = "5" Or CodTipoNota = "6" _
+                                        Or CodTipoNota = "7" Or CodTipoNota = "8"
         End Get
     End Property
     Public Sub New()
@@ -392,7 +390,7 @@ Public Class CTipoNotaData
             ' Field 11 of the customer row picks the rule. "D" or "0" defer to the document type,
             ' "S" always shows prices and "N" never does. Any other value is read as a number
             ' whose bits mark the types without prices.
-            sValorado = CStr(drCliente.Value(11)).ToUpper
+            sValorado = CStr(drCliente.Value(Importacion.CClienteData.CampoIndex.c_VALORACION_NOTA)).ToUpper
             ' "0" is caught here, so the bit tests below never see a zero mask.
             If sValorado = "D" Or sValorado = "0" Then
                 oTipoNota = New CTipoNotaData

@@ -93,8 +93,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
             ' built.
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
-
             ReDim m_Columnas(5)
 
             ' Layout is number 10, type 2, amount 8, date 16 and remarks 60, each starting where
@@ -122,8 +120,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Shared Function AgregarGasto(ByVal Importe As Decimal, ByVal CodTipoGasto As String, ByVal Observaciones As String) As CErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "::AgregarGasto('"
-            Dim strFuncion As String = GetType(CGastoData).Name + MT + Importe.ToString() + "', '" + CodTipoGasto + "', '" + Observaciones + "')"
+            Dim strFuncion As String = GetType(CGastoData).Name + "::AgregarGasto('" + Importe.ToString() + "', '" + CodTipoGasto + "', '" + Observaciones + "')"
             Dim objGastoData As CGastoData
 
             Try
@@ -231,8 +228,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
         Public Sub New()
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
-
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
 
             ReDim m_Columnas(4)
 
@@ -398,8 +393,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
-
             ReDim m_Columnas(42)
 
             ' The first argument and the array slot equal the CampoIndex position. Rows are read
@@ -541,8 +534,6 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, PocketPC.Intersoft.Crypto.Licencia.CGlobalData.EncriptarExportacion)
 
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
-
             ReDim m_Columnas(20)
 
             ' Offsets are note 0 to 10, type at 10, article 11 to 29, then the amounts. The record
@@ -576,7 +567,7 @@ Namespace Intersoft.Database.Tablas.Exportacion
 
             ' The key width is taken from columns 0 and 1, which must stay NUM_NOTA (10) and
             ' COD_TIPO_NOTA (1), giving an 11-character prefix.
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_NUM_NOTA, m_Columnas(0).Ancho + m_Columnas(1).Ancho)
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_NUM_NOTA).Posicion, m_Columnas(0).Ancho + m_Columnas(1).Ancho)
 
         End Sub
 

@@ -6,11 +6,8 @@ Imports System.Data.OleDb
 
 Imports PocketPC.Intersoft.Text
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.File
-Imports PocketPC.Intersoft.Preventa.Sql92
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
-Imports PocketPC.Intersoft.Database.Tablas.Ventas
 Imports PocketPC.Intersoft.Database.Busqueda
 
 Namespace Intersoft.Database.Tablas.Importacion
@@ -59,17 +56,13 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     Public Shared ReadOnly Property Directorio() As String
       Get
-        Dim Ruta As String
-        Ruta = CTablasImportacion.Dir
-        Return Ruta
+        Return CTablasImportacion.Dir
       End Get
     End Property
 
     Public Shared ReadOnly Property NombreFichero() As String
       Get
-        Dim strFich As String
-        strFich = CConfigDir.NombreFichero(m_NombreFichero, False)
-        Return strFich
+        Return CConfigDir.NombreFichero(m_NombreFichero, False)
       End Get
     End Property
 
@@ -129,7 +122,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     'Creamos las columnas de la tabla.
     Private Sub Inicializar(ByVal bMantenerIndice As Boolean, ByVal bCrearIndiceModelos As Boolean, ByVal iAnchoModelo As Integer)
-      Dim Err As New CErrorDesc
       Dim strDirIndices As String
 
       ' Layout in characters: code 0-17, family 18-24, name 25-54, ten price lists of 7 from 55 to
@@ -237,7 +229,7 @@ Namespace Intersoft.Database.Tablas.Importacion
           dr.Value(CampoIndex.c_IMPRIMIR) = "D"
 
           ' The insert key is taken from the row's own code so the row lands in code order.
-          m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_CODIGO))
+          m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
           Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, False)
           If Err.MsgBoxError Then Return Err
         Next i
@@ -300,7 +292,7 @@ Namespace Intersoft.Database.Tablas.Importacion
       Dim RutaImgen As String
 
       ' Trim strips the padding of the fixed-width code column.
-      CodArt = CType(drArticulo.Value(0), String).Trim
+      CodArt = CType(drArticulo.Value(CampoIndex.c_CODIGO), String).Trim
       Dir = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES)
       RutaImgen = Dir & CEmpresaData.CodigoEmpresa & CodArt & ".jpg"
 

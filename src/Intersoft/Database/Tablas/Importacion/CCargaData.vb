@@ -6,11 +6,8 @@ Imports System.Data.OleDb
 
 Imports PocketPC.Intersoft.Text
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.File
-Imports PocketPC.Intersoft.Preventa.Sql92
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
-Imports PocketPC.Intersoft.Database.Tablas.Ventas
 Imports PocketPC.Intersoft.Database.Busqueda
 
 Namespace Intersoft.Database.Tablas.Importacion
@@ -40,17 +37,13 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     Public Shared ReadOnly Property Directorio() As String
       Get
-        Dim Ruta As String
-        Ruta = CTablasImportacion.Dir
-        Return Ruta
+        Return CTablasImportacion.Dir
       End Get
     End Property
 
     Public Shared ReadOnly Property NombreFichero() As String
       Get
-        Dim strFich As String
-        strFich = CConfigDir.NombreFichero(m_NombreFichero, False)
-        Return strFich
+        Return CConfigDir.NombreFichero(m_NombreFichero, False)
       End Get
     End Property
 
@@ -81,7 +74,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 
     'Creamos las columnas de la tabla.
     Private Sub Inicializar()
-      Dim Err As New CErrorDesc
 
       ReDim m_Columnas(5)
 
@@ -100,8 +92,6 @@ Namespace Intersoft.Database.Tablas.Importacion
       m_DBIndex(0) = New CClusteredIndex(Me)
 
       m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CampoIndex.c_COD_ARTICULO))
-
-      If Not System.IO.File.Exists(Me.Ruta) Then Exit Sub
 
     End Sub
 
@@ -127,7 +117,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         dr.Value(CampoIndex.c_UNIDADES_2) = 20D
         dr.Value(CampoIndex.c_UNIDADES_3) = 30D
 
-        m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_COD_ARTICULO))
+        m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_COD_ARTICULO)
         Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, True)
         If Err.MsgBoxError Then Return Err
 
@@ -138,7 +128,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         dr.Value(CampoIndex.c_UNIDADES_2) = 20D
         dr.Value(CampoIndex.c_UNIDADES_3) = 30D
 
-        m_BusquedaCodigo.Valor = dr.Value(CInt(CampoIndex.c_COD_ARTICULO))
+        m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_COD_ARTICULO)
         Err = Me.InsertarOrdenado(dr, m_BusquedaCodigo, True)
         If Err.MsgBoxError Then Return Err
 

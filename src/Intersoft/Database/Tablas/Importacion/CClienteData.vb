@@ -1,6 +1,3 @@
-Imports PocketPC.Intersoft.Database.FileControl
-
-
 Namespace Intersoft.Database.Tablas.Importacion
 
     ''' <summary>
@@ -82,7 +79,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 #End Region
         Private Sub Inicializar()
-            Dim Ret As New Errors.CErrorDesc
             ReDim m_Columnas(28)
             ' Offsets are cumulative: each column starts where the previous one ends, e.g.
             ' c_RAZON_SOCIAL at 40 = 10 + 30. Widening or inserting a column means shifting every
@@ -191,7 +187,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         Public Function AnadirCliente(ByRef dr As CFileRow) As Errors.IErrorDesc
             Dim Ret As New Errors.CErrorDesc
             m_BusquedaCodigo.Valor = dr.Value(CampoIndex.c_CODIGO)
-            Dim str As String = dr.ToString()
             Ret = InsertarOrdenado(dr, m_BusquedaCodigo)
             If Ret.IsError Then
                 AnadirCliente = Ret

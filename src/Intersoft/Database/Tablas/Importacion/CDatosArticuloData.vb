@@ -74,7 +74,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 
         Private Sub Inicializar()
-            Dim objErrorDesc As CErrorDesc = New CErrorDesc
 
 
             ReDim m_Columnas(6)
@@ -115,8 +114,7 @@ Namespace Intersoft.Database.Tablas.Importacion
                                        ) As IErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "COfertaData::BuscarPorCodigo("
-            Dim strFuncion As String = MT + Cliente + ", " + Articulo + ")"
+            Dim strFuncion As String = "COfertaData::BuscarPorCodigo(" + Cliente + ", " + Articulo + ")"
 
             Try
 
@@ -148,8 +146,7 @@ Namespace Intersoft.Database.Tablas.Importacion
                                    ) As IErrorDesc
 
             Dim objErrorDesc As CErrorDesc = New CErrorDesc
-            Const MT As String = "COfertaData::BuscarPorCodigo("
-            Dim strFuncion As String = MT + Cliente + ", " + Articulo + ")"
+            Dim strFuncion As String = "COfertaData::BuscarPorCodigo(" + Cliente + ", " + Articulo + ")"
 
             Try
 

@@ -6,10 +6,7 @@ Imports System.IO
 Imports PocketPC.Intersoft
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database
-Imports PocketPC.Intersoft.Database.FileTable
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.View
-Imports PocketPC.Intersoft.Database.ViewCondition
 Imports PocketPC.Intersoft.Preventa.Config
 
 
@@ -66,7 +63,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' left-aligned.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_NOMBRE + 1)
@@ -81,7 +77,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_CODIGO) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' Searches on the code column alone. Each call of BuscarPorCodigo overwrites its
             ' value, so all lookups on this instance share it.
@@ -129,7 +125,7 @@ FinError:
             m_BusquedaCodigo.Valor = CodFamilia
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_CODIGO).BuscarPrimero(m_BusquedaCodigo, dr)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarPrimero(m_BusquedaCodigo, dr)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

@@ -6,10 +6,7 @@ Imports System.IO
 Imports PocketPC.Intersoft
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database
-Imports PocketPC.Intersoft.Database.FileTable
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.View
-Imports PocketPC.Intersoft.Database.ViewCondition
 Imports PocketPC.Intersoft.Preventa.Config
 
 
@@ -69,7 +66,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         ''' and tax code 26-27.
         ''' </summary>
         Private Sub Inicializar()
-            Dim objError As New CErrorDesc
 
             ' Redimensionamiento de array de columnas
             ReDim m_Columnas(CampoIndex.c_COD_IMPUESTO_NOMBRE + 1)
@@ -86,7 +82,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             ReDim m_DBIndex(1)
 
             '   Creamos el indice primario(por codigo) para la lectura secuencial
-            m_DBIndex(CampoIndex.c_COD_ARTICULO) = New CClusteredIndex(Me)
+            m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado) = New CClusteredIndex(Me)
 
             ' The key is the article column alone, so one article can have several rows, told
             ' apart by amount type.
@@ -180,7 +176,7 @@ FinError:
             m_BusquedaCodigo.Valor = CodArticulo
 
             '   realizamos la búsqueda
-            objError = m_DBIndex(CampoIndex.c_COD_ARTICULO).BuscarTodos(m_BusquedaCodigo, drs)
+            objError = m_DBIndex(CFileIndexBase.eTipoIndice.Clusterizado).BuscarTodos(m_BusquedaCodigo, drs)
 
             '   Cerramos el fichero
             If bAbrirFichero Then

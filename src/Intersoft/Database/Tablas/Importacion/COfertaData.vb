@@ -1,6 +1,5 @@
 Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.Indices
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Preventa.Config
 
@@ -69,7 +68,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(15) {}
             'Columnas
@@ -105,7 +103,7 @@ Namespace Intersoft.Database.Tablas.Importacion
             m_DBIndex(0) = New CClusteredIndex(Me)
 
             'Cargar busquedas
-            m_BusquedaCodigo = New CBusquedaTexto(CampoIndex.c_TIPO, _
+            m_BusquedaCodigo = New CBusquedaTexto(m_Columnas(CampoIndex.c_TIPO).Posicion, _
                                                   m_Columnas(CampoIndex.c_TIPO).Ancho + _
                                                   m_Columnas(CampoIndex.c_CODIGO_1).Ancho + _
                                                   m_Columnas(CampoIndex.c_CODIGO_2).Ancho)

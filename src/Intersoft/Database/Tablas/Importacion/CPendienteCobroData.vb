@@ -17,9 +17,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property Directorio() As String
             Get
 
-                Dim sDir As String = CTablasImportacion.Dir
-
-                Return sDir
+                Return CTablasImportacion.Dir
 
             End Get
         End Property
@@ -28,9 +26,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property NombreFichero() As String
             Get
 
-                Dim Ret As String = CConfigDir.NombreFichero(m_NombreFichero, False)
-
-                Return ret
+                Return CConfigDir.NombreFichero(m_NombreFichero, False)
             End Get
         End Property
 
@@ -50,8 +46,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 
         Private Sub Inicializar()
-
-            Dim Err As New CErrorDesc
 
             ' Each start follows the previous end. For example, the pending amount starts at 41 +
             ' 8 = 49, and the record ends at 49 + 8 = 57.

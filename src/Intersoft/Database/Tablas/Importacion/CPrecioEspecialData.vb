@@ -15,9 +15,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property Directorio() As String
             Get
 
-                Dim sDir As String = CTablasImportacion.Dir
-
-                Return sDir
+                Return CTablasImportacion.Dir
 
             End Get
         End Property
@@ -26,9 +24,7 @@ Namespace Intersoft.Database.Tablas.Importacion
         Shared ReadOnly Property NombreFichero() As String
             Get
 
-                Dim Ret As String = CConfigDir.NombreFichero(m_NombreFichero, False)
-
-                Return ret
+                Return CConfigDir.NombreFichero(m_NombreFichero, False)
             End Get
         End Property
 
@@ -48,8 +44,6 @@ Namespace Intersoft.Database.Tablas.Importacion
         End Sub
 
         Private Sub Inicializar()
-
-            Dim Err As New CErrorDesc
 
             ReDim m_Columnas(7)
             ' Column 0 is one character with default "1". Each start follows the previous end, and

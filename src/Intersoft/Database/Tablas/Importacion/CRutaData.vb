@@ -1,6 +1,5 @@
 Imports System.IO
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.Database.Tablas.Base
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Busqueda
 
@@ -56,7 +55,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 #Region " Metodos "
 
         Private Sub Inicializar()
-            Dim ed As New CErrorDesc
 
             'Creamos las columnas de la tabla
             ReDim m_Columnas(3)
@@ -133,16 +131,16 @@ Namespace Intersoft.Database.Tablas.Importacion
             Try
                 Dim col As CFileColumn
                 col = m_Columnas(CampoIndex.c_CODIGO)
-                Dim o As New CBusquedaCampo(col)
+                Dim objBusqueda As New CBusquedaCampo(col)
                 ' The route code goes through the code column's StringToFormat, so it is compared
                 ' in that column's stored form.
-                o.Valor = col.StringToFormat(CodRuta, True)
+                objBusqueda.Valor = col.StringToFormat(CodRuta, True)
 
                 ' bPrimero True gives the route's first record, False its last.
                 If bPrimero Then
-                    ed = m_DBIndex(0).BuscarPrimero(o, dr)
+                    ed = m_DBIndex(0).BuscarPrimero(objBusqueda, dr)
                 Else
-                    ed = m_DBIndex(0).BuscarUltimo(o, dr)
+                    ed = m_DBIndex(0).BuscarUltimo(objBusqueda, dr)
                 End If
 
             Catch ex As Exception

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports PocketPC.Intersoft.Errors
-Imports PocketPC.Intersoft.Database.Tablas.Base
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Busqueda
 
@@ -61,7 +60,6 @@ Namespace Intersoft.Database.Tablas.Importacion
 #Region " Metodos "
 
         Private Sub Inicializar()
-            Dim ed As New CErrorDesc
 
             'Creamos las columnas de la tabla
             ReDim m_Columnas(4)

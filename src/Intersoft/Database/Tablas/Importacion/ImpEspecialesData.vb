@@ -1,7 +1,6 @@
 Imports System.Text
 Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Database.Busqueda
-Imports PocketPC.Intersoft.Database.Indices
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Preventa.Config
 
@@ -53,7 +52,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(2) {}
             'Columnas
@@ -225,7 +223,6 @@ Namespace Intersoft.Database.Tablas.Importacion
             Inicializar()
         End Sub
         Private Sub Inicializar()
-            Dim lError As New CErrorDesc
 
             m_Columnas = New CFileColumn(13) {}
             'Columnas
@@ -367,8 +364,6 @@ Namespace Intersoft.Database.Tablas.Importacion
                 drNew.Value(CampoIndex.c_TIPO_LINEA6) = "0"
                 drNew.Value(CampoIndex.c_TEXTO_LINEA6) = ""
 
-                Dim strRegistro As String = drNew.ToString
-
                 ' The key is read back from the row, so the search value always agrees with the
                 ' stored code.
                 m_BusquedaCodigo.Valor = drNew.Value(CampoIndex.c_COD_CLIENTE)
@@ -394,8 +389,6 @@ Namespace Intersoft.Database.Tablas.Importacion
                 drNew.Value(CampoIndex.c_TEXTO_LINEA5) = ""
                 drNew.Value(CampoIndex.c_TIPO_LINEA6) = "0"
                 drNew.Value(CampoIndex.c_TEXTO_LINEA6) = ""
-
-                strRegistro = drNew.ToString
 
                 m_BusquedaCodigo.Valor = drNew.Value(CampoIndex.c_COD_CLIENTE)
                 lError = InsertarOrdenado(drNew, m_BusquedaCodigo, False)

@@ -127,8 +127,6 @@ Namespace Intersoft.Database.Tablas.Temporales
             ' of IDNota; for example, IDNota 15 appends "15".
             MyBase.New(Directorio, NombreFichero & IDNota, m_ExtensionFichero, False)
 
-            Dim mError As New CErrorDesc
-
             ' Entries 0 to 63 are filled, one for each CampoIndex member.
             ReDim m_Columnas(64)
 
@@ -213,7 +211,7 @@ Namespace Intersoft.Database.Tablas.Temporales
             m_DBIndex(0) = New CClusteredIndex(Me)
 
             ' Lookups by note go through the first column, which holds the note ID.
-            m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CInt(CampoIndex.c_IDNOTA)))
+            m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(CampoIndex.c_IDNOTA))
 
         End Sub
 
