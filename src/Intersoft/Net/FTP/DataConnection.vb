@@ -90,9 +90,6 @@ Namespace Intersoft.Net.FTP
 
 				SourceStream = New System.IO.FileStream(PathName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
-				Dim Length As Long = SourceStream.Length
-				Dim TotFBytesRead As Long = 0
-
 				' Create a 4K buffer.  4K is simply something I invented.
 				Dim Buffer(BlockSize) As Byte
 
@@ -109,8 +106,6 @@ Namespace Intersoft.Net.FTP
 						BytesRead = m_clientSocket.Send(Buffer, BytesRead, 0)
 						' If we didn't get anything, you're done.
 					End If
-
-					TotFBytesRead += BytesRead
 				Loop While BytesRead > 0
 			Catch ex As Exception
 				Err.Publish(ex, Nothing)
@@ -196,7 +191,6 @@ Namespace Intersoft.Net.FTP
 				End If
 
 				Dim buff(BlockSize) As Byte
-				Dim iTotBytesRead As Integer
 				Dim DataBuff As String = ""
 
 				'Loop until we received empty byte(s) - The last packet will always contain 0 bytes
@@ -210,7 +204,6 @@ Namespace Intersoft.Net.FTP
 						' each byte as one character, so a name goes back to the server as the same bytes.
 						DataBuff &= Encoding.GetEncoding("iso-8859-1").GetString(buff, 0, BytesRead)
 					End If
-					iTotBytesRead += BytesRead
 				Loop While BytesRead > 0
 
 				Err = ParseDirList(DataBuff, objItems, CurrentFTPDir)
