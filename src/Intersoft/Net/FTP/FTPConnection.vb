@@ -491,9 +491,8 @@ Public Class FTPConnection
 
     Protected Overridable Function SendCommand(ByVal Command As String) As SocketError
         Dim objError As New SocketError
-        Dim strTemp As String = ""
         Try
-            Dim arrSend(1024) As Byte
+            Dim arrSend() As Byte
             Dim iBytesSent As Integer
             RaiseEvent Debug(0, Command)
             arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & Convert.ToChar(13) & Convert.ToChar(10)) 'Los nombres, con los mismos bytes del listado
