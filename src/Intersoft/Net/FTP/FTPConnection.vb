@@ -536,14 +536,14 @@ Public Class FTPConnection
         Try
             Dim arrbReceived(1024) As Byte
             Dim iBytesReceived As Integer
-            Dim strSend As String
+            Dim strReceived As String
             Me.WaitTime = m_iRXTimeOut
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strSend = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
-            strSend = strSend.Trim
-            RaiseEvent Debug(1, strSend)
-            If strSend.Substring(0, 1) = "4" Or strSend.Substring(0, 1) = "5" Then
+            strReceived = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            strReceived = strReceived.Trim
+            RaiseEvent Debug(1, strReceived)
+            If strReceived.Substring(0, 1) = "4" Or strReceived.Substring(0, 1) = "5" Then
                 Throw New System.Exception("Imposible acceder al servidor FTP")
             End If
             Return objError
@@ -558,26 +558,26 @@ Public Class FTPConnection
         Try
             Dim arrbReceived(1024) As Byte
             Dim iBytesReceived As Integer
-            Dim strSend As String
+            Dim strReceived As String
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strSend = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
-            RaiseEvent Debug(1, strSend)
+            strReceived = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            RaiseEvent Debug(1, strReceived)
             Dim i As Integer
-            Dim strTemp() As String = strSend.Split(Convert.ToChar(10))
+            Dim strLines() As String = strReceived.Split(Convert.ToChar(10))
             Dim iNumLines As Integer = 0
-            For Each strSend In strTemp
-                strSend = strSend.Trim
-                If strSend <> "" AndAlso strSend.Length > 0 Then
+            For Each strReceived In strLines
+                strReceived = strReceived.Trim
+                If strReceived <> "" AndAlso strReceived.Length > 0 Then
                     iNumLines = iNumLines + 1
                 End If
             Next
             ReDim objResp(0 To iNumLines - 1)
             i = 0
-            For Each strSend In strTemp
-                strSend = strSend.Trim
-                If strSend <> "" AndAlso strSend.Length > 0 Then
-                    objResp(i) = New FTPResponse(strSend)
+            For Each strReceived In strLines
+                strReceived = strReceived.Trim
+                If strReceived <> "" AndAlso strReceived.Length > 0 Then
+                    objResp(i) = New FTPResponse(strReceived)
                     i = i + 1
                 End If
             Next
