@@ -540,7 +540,7 @@ Public Class FTPConnection
             Me.WaitTime = m_iRXTimeOut
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strReceived = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            strReceived = System.Text.Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
             strReceived = strReceived.Trim
             RaiseEvent Debug(1, strReceived)
             If strReceived.Substring(0, 1) = "4" Or strReceived.Substring(0, 1) = "5" Then
@@ -561,7 +561,7 @@ Public Class FTPConnection
             Dim strReceived As String
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strReceived = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            strReceived = System.Text.Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
             RaiseEvent Debug(1, strReceived)
             Dim i As Integer
             Dim strLines() As String = strReceived.Split(Convert.ToChar(10))
