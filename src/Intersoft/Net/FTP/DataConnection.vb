@@ -235,7 +235,7 @@ Namespace Intersoft.Net.FTP
 			Try
 				' Lines are split on LF only. The Trim on each line removes the CR of CRLF
 				' listings.
-				Dim strLines() As String = DirList.Split(Convert.ToChar(10))
+				Dim strLines() As String = DirList.Split(ControlChars.Lf)
 				Dim strTokens() As String
 
 				' Loop through each lines...

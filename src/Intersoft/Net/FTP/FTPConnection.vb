@@ -495,7 +495,7 @@ Public Class FTPConnection
             Dim arrSend() As Byte
             Dim iBytesSent As Integer
             RaiseEvent Debug(0, Command)
-            arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & Convert.ToChar(13) & Convert.ToChar(10)) 'Los nombres, con los mismos bytes del listado
+            arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & vbCrLf) 'Los nombres, con los mismos bytes del listado
             Dim iTotalSent As Integer = 0
             Do 'Enviamos el comando
                 objError = Me.SendToSocket(arrSend, iBytesSent)
@@ -564,7 +564,7 @@ Public Class FTPConnection
             strReceived = System.Text.Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
             RaiseEvent Debug(1, strReceived)
             Dim i As Integer
-            Dim strLines() As String = strReceived.Split(Convert.ToChar(10))
+            Dim strLines() As String = strReceived.Split(ControlChars.Lf)
             Dim iNumLines As Integer = 0
             For Each strReceived In strLines
                 strReceived = strReceived.Trim
