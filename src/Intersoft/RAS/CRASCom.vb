@@ -567,7 +567,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetRasData(ByVal strLogin As String, ByRef strUserName As String, ByRef strPassword As String, ByRef strDomain As String, ByRef dwCountryCode As Integer, ByRef strPhoneNumber As String, ByRef strAreaCode As String, ByRef strDeviceName As String, ByRef strReserved As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRasCom:GetRasData"
+        Dim strModule As String = "CRasCom:GetRasData"
 
         Try
             ' VB array bounds are inclusive, so each buffer holds 1025 bytes. Only the first 1024
@@ -591,7 +591,7 @@ Public Class CRASCom
             strDeviceName = FromLPWSTR2String(baDeviceName, 1024)
 
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -602,7 +602,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function CreateRasEntry(ByVal strLogin As String, ByRef strUserName As String, ByRef strPassword As String, ByRef strDomain As String, ByRef dwCountryCode As Integer, ByRef strPhoneNumber As String, ByRef strAreaCode As String, ByRef strDeviceName As String, ByRef strReserved As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRasCom:CreateRasEntry"
+        Dim strModule As String = "CRasCom:CreateRasEntry"
 
         Try
             Dim intResp As Integer
@@ -611,7 +611,7 @@ Public Class CRASCom
                 Throw New Exception(GetErrorDesc(-1 * intResp))
             End If
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -623,7 +623,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetConnections(ByRef strConexiones() As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMessage As String = "CRASConn:GetConnections"
+        Dim strModule As String = "CRASConn:GetConnections"
 
         Try
             Dim strTemp As String = ""
@@ -658,7 +658,7 @@ Public Class CRASCom
             Next
 
         Catch ex As Exception
-            objError.Publish(ex, strMessage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -689,14 +689,14 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetConnectionsEntries(ByRef strConexiones As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRASConn:GetConnectionsEntries"
+        Dim strModule As String = "CRASConn:GetConnectionsEntries"
 
         Try
             Dim ba(1024) As Byte
             Call IntersoftAPI.InterRAS.EnumEntries(ba)
             strConexiones = FromLPWSTR2String(ba, 1024)
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
