@@ -692,9 +692,9 @@ Public Class CRASCom
         Dim strModule As String = "CRASConn:GetConnectionsEntries"
 
         Try
-            Dim ba(1024) As Byte
-            Call IntersoftAPI.InterRAS.EnumEntries(ba)
-            strConexiones = FromLPWSTR2String(ba, 1024)
+            Dim baEntries(1024) As Byte
+            Call IntersoftAPI.InterRAS.EnumEntries(baEntries)
+            strConexiones = FromLPWSTR2String(baEntries, 1024)
         Catch ex As Exception
             objError.Publish(ex, strModule)
         End Try
@@ -710,9 +710,9 @@ Public Class CRASCom
         Dim strModule As String = "CRASConn:GetDevices"
 
         Try
-            Dim bconect(1024) As Byte
-            Call IntersoftAPI.InterRAS.EnumDev(bconect)
-            strDevices = FromLPWSTR2String(bconect, 1024)
+            Dim baDevices(1024) As Byte
+            Call IntersoftAPI.InterRAS.EnumDev(baDevices)
+            strDevices = FromLPWSTR2String(baDevices, 1024)
         Catch ex As Exception
             objError.Publish(ex, strModule)
         End Try
