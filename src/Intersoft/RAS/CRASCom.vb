@@ -743,16 +743,16 @@ Public Class CRASCom
     ''' </summary>
     Private Shared Function FromLPWSTR2String(ByVal cadena() As Byte, ByVal Tamano As Integer) As String
         Dim temp As String = ""
-        Dim caracter_ansi As String
-        Dim bytes As String = System.Text.Encoding.Unicode.GetString(cadena, 0, Tamano)
+        Dim caracter As String
+        Dim texto As String = System.Text.Encoding.Unicode.GetString(cadena, 0, Tamano)
         Dim i As Integer
-        For i = 0 To bytes.Length - 1
-            caracter_ansi = bytes.Substring(i, 1)
+        For i = 0 To texto.Length - 1
+            caracter = texto.Substring(i, 1)
             ' The first NUL ends the string, so anything after it in the buffer is ignored.
-            If Asc(caracter_ansi) = 0 Then
+            If Asc(caracter) = 0 Then
                 Return temp
             Else
-                temp = temp & bytes.Substring(i, 1)
+                temp = temp & texto.Substring(i, 1)
             End If
         Next
         Return temp
