@@ -226,7 +226,7 @@ Namespace Intersoft.Net.FTP
 
 			Dim i As Integer
 			Dim lTotItems As Integer
-			Dim tmp() As String
+			Dim strDateParts() As String
 
 			If DirList.Length = 0 Then
 				Return Err
@@ -300,10 +300,10 @@ Namespace Intersoft.Net.FTP
 						' For 4 tokens: MM-DD-YY date, hh:mm time with an AM/PM suffix, "<DIR>" or
 						' size, and name. Lines with any other token count, such as totals or
 						' blank lines, are skipped.
-						tmp = strTokens(0).Split("-"c)
+						strDateParts = strTokens(0).Split("-"c)
 
 						' Get a four-digit year from a date like this: 05-24-80 (1980) or 05-24-1980
-						strDate = Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Int32.Parse(tmp(2))).ToString
+						strDate = Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Int32.Parse(strDateParts(2))).ToString
 						' Example: 1999/05/14 09:23PM
 						Dim strTime() As String
 
@@ -314,7 +314,7 @@ Namespace Intersoft.Net.FTP
 						If strTokens(1).ToUpper.EndsWith("AM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12).ToString
 						If strTokens(1).ToUpper.EndsWith("PM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12 + 12).ToString
 
-						Dim d As New DateTime(Int32.Parse(strDate), Int32.Parse(tmp(0)), Int32.Parse(tmp(1)), Int32.Parse(strTime(0)), Int32.Parse(strTime(1)), 0)
+						Dim d As New DateTime(Int32.Parse(strDate), Int32.Parse(strDateParts(0)), Int32.Parse(strDateParts(1)), Int32.Parse(strTime(0)), Int32.Parse(strTime(1)), 0)
 						' Add to collection...
 						If (strTokens(2).ToUpper = "<DIR>") Then
 							objItems(lTotItems) = New FTPFile(strTokens(3), 0, strTokens(2), "", "", d, True, CurrentFTPDirectory)
