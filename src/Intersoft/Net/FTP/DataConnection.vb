@@ -6,7 +6,7 @@ Imports System.Text
 Namespace Intersoft.Net.FTP
 
 	''' <summary>
-	''' Clase que representa la Interfaz de usuario del Wrapper de Comunicaciones
+	''' Conexión de datos del FTP: recibe listados y ficheros y envía ficheros
 	''' </summary>
 	Public Class DataConnection
 		Inherits SocketConnection
@@ -26,7 +26,7 @@ Namespace Intersoft.Net.FTP
 		''' <summary>
 		''' Open a connection in ACTIVE mode
 		''' </summary>
-		''' <returns>0 si no ha habido error</returns>
+		''' <returns>Un SocketError vacío si no ha habido error</returns>
 		Public Overloads Function Connect() As SocketError
 			Dim Err As SocketError = New SocketError
 
@@ -35,7 +35,7 @@ Namespace Intersoft.Net.FTP
 				Dim ipAddress As IPAddress = Dns.Resolve(m_strHost).AddressList(0)
 				MyBase.m_clientSocket.Bind(New IPEndPoint(ipAddress, 0))   'Escuchamos el en primer puerto disponible
 				m_iPort = DirectCast(m_clientSocket.LocalEndPoint, IPEndPoint).Port
-				MyBase.m_clientSocket.Listen(0) 'Escuchamos en el puerto asignado por el sistema (0 = first available port)
+				MyBase.m_clientSocket.Listen(0) 'Escuchamos en el puerto asignado por el sistema
 				m_bPassive = False
 			Catch ex As Exception
 				Err.Publish(ex, Nothing)
@@ -47,7 +47,7 @@ Namespace Intersoft.Net.FTP
 		''' <summary>
 		''' Open a connection in PASSIVE mode
 		''' </summary>
-		''' <returns>True si no ha habido error; en caso contrario, un Msg de Error</returns>
+		''' <returns>Un SocketError vacío si no ha habido error</returns>
 		Public Overloads Function Connect(ByVal strHost As String, ByVal iPort As Integer) As SocketError
 			Dim Err As SocketError = New SocketError
 
@@ -254,16 +254,6 @@ Namespace Intersoft.Net.FTP
 						strTokens(8) = String.Join(" ", strTokens, 8, (strTokens.Length - 8))
 						ReDim Preserve strTokens(8)
 					End If
-
-					' Example of DIR (a file)
-					' 29 May 2001 - 03:22:00 PM     7,525 7000.zip
-					' strTokens(0)                            '29 May 2001 - 03:22:00 PM
-					' strTokens(1)                            '7,525
-					' strTokens(2)                            '7000.zip
-
-					' Example of DIR (a folder)
-					' stackphp.4.2.1.pre3.zip              This is a file inside the folder listing
-					' 29 May 2001                <DIR>    This is the folder in a listing
 
 					If (strTokens.Length = 9) Then
 						'FILE
