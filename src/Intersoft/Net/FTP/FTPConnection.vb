@@ -404,7 +404,6 @@ Public Class FTPConnection
                     End If
                 End If
             Next
-            Exit Try
         Catch ex As Exception
             objError.Publish(ex)
         End Try
