@@ -48,8 +48,7 @@ Public Class FTPConnection
         m_thrFTP.Start()
     End Sub
     Protected Sub ConnectWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.Connect(m_strUserName, m_strPassword)
+        Dim objError As SocketError = Me.Connect(m_strUserName, m_strPassword)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -97,8 +96,7 @@ Public Class FTPConnection
         m_thrFTP.Start()
     End Sub
     Protected Sub DisconnectWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.Disconnect()
+        Dim objError As SocketError = Me.Disconnect()
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -106,15 +104,13 @@ Public Class FTPConnection
         End If
     End Sub
     Public Function Disconnect() As SocketError
-        Dim objError As New SocketError
         If m_objDataConn IsNot Nothing Then
             m_objDataConn.Dispose()
             m_objDataConn = Nothing
         End If
         Me.SendCommand("QUIT")
         Me.WaitForOKResponse("Al terminar sesion")
-        objError = MyBase.Disconnect()
-        Return objError
+        Return MyBase.Disconnect()
     End Function
 
     Public Sub UploadFileWithEvent(ByRef localFile As String, ByVal remoteFile As String)
@@ -125,8 +121,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub UploadFileWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.UploadFile(Me.m_strLocalFile, Me.m_strRemoteFile)
+        Dim objError As SocketError = Me.UploadFile(Me.m_strLocalFile, Me.m_strRemoteFile)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -213,8 +208,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub DownloadFileWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.DownloadFile(Me.m_strRemoteFile, Me.m_strLocalFile)
+        Dim objError As SocketError = Me.DownloadFile(Me.m_strRemoteFile, Me.m_strLocalFile)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -286,9 +280,8 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub GetDirFilesWithEvent_Thread()
-        Dim objError As New SocketError
         Dim objItems() As FTPFile
-        objError = Me.GetDirFiles(Me.m_strCurDir, objItems)
+        Dim objError As SocketError = Me.GetDirFiles(Me.m_strCurDir, objItems)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -359,9 +352,8 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub GetCurrentDirWithEvent_Thread()
-        Dim objError As New SocketError
         Dim CurDir As String
-        objError = Me.GetCurrentDir(CurDir)
+        Dim objError As SocketError = Me.GetCurrentDir(CurDir)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -417,8 +409,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub SetCurrentDirWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.SetCurrentDir(Me.m_strCurDir)
+        Dim objError As SocketError = Me.SetCurrentDir(Me.m_strCurDir)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
