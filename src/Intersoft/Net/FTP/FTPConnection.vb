@@ -665,7 +665,7 @@ Public Class FTPConnection
                     strTemp = strTemp.Substring(iPos + 1, iPos2 - iPos - 1)
                     Dim i As Integer
                     For i = 0 To strTemp.Length - 1
-                        If Not Char.IsDigit(CType(strTemp.Substring(i, 1), Char)) Then
+                        If Not Char.IsDigit(strTemp.Chars(i)) Then
                             Exit For
                         End If
                     Next
