@@ -586,21 +586,21 @@ Public Class FTPConnection
         Next
         Return Me.WaitForOKResponse(cadError)
     End Function
-    Protected Function IsResponseOK(ByVal objResp() As FTPResponse, ByRef objError As FTPResponse) As Boolean
+    Protected Function IsResponseOK(ByVal objResp() As FTPResponse, ByRef objFTPError As FTPResponse) As Boolean
         Try
             If objResp IsNot Nothing Then
                 Dim objResp2 As FTPResponse
                 For Each objResp2 In objResp
                     If Len(objResp2.Codigo) > 0 Then
                         If objResp2.IsError = True Then
-                            objError = objResp2
+                            objFTPError = objResp2
                             Return False
                         End If
                     End If
                 Next
                 Return True
             Else
-                objError = Nothing
+                objFTPError = Nothing
                 Return False
             End If
         Catch ex As Exception
