@@ -567,7 +567,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetRasData(ByVal strLogin As String, ByRef strUserName As String, ByRef strPassword As String, ByRef strDomain As String, ByRef dwCountryCode As Integer, ByRef strPhoneNumber As String, ByRef strAreaCode As String, ByRef strDeviceName As String, ByRef strReserved As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRasCom:GetRasData"
+        Dim strModule As String = "CRasCom:GetRasData"
 
         Try
             ' VB array bounds are inclusive, so each buffer holds 1025 bytes. Only the first 1024
@@ -591,7 +591,7 @@ Public Class CRASCom
             strDeviceName = FromLPWSTR2String(baDeviceName, 1024)
 
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -602,7 +602,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function CreateRasEntry(ByVal strLogin As String, ByRef strUserName As String, ByRef strPassword As String, ByRef strDomain As String, ByRef dwCountryCode As Integer, ByRef strPhoneNumber As String, ByRef strAreaCode As String, ByRef strDeviceName As String, ByRef strReserved As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRasCom:CreateRasEntry"
+        Dim strModule As String = "CRasCom:CreateRasEntry"
 
         Try
             Dim intResp As Integer
@@ -611,7 +611,7 @@ Public Class CRASCom
                 Throw New Exception(GetErrorDesc(-1 * intResp))
             End If
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -623,7 +623,7 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetConnections(ByRef strConexiones() As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMessage As String = "CRASConn:GetConnections"
+        Dim strModule As String = "CRASConn:GetConnections"
 
         Try
             Dim strTemp As String = ""
@@ -658,7 +658,7 @@ Public Class CRASCom
             Next
 
         Catch ex As Exception
-            objError.Publish(ex, strMessage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -689,14 +689,14 @@ Public Class CRASCom
     ''' </summary>
     Public Shared Function GetConnectionsEntries(ByRef strConexiones As String) As IErrorDesc
         Dim objError As New CErrorDesc
-        Dim strMesage As String = "CRASConn:GetConnectionsEntries"
+        Dim strModule As String = "CRASConn:GetConnectionsEntries"
 
         Try
-            Dim ba(1024) As Byte
-            Call IntersoftAPI.InterRAS.EnumEntries(ba)
-            strConexiones = FromLPWSTR2String(ba, 1024)
+            Dim baEntries(1024) As Byte
+            Call IntersoftAPI.InterRAS.EnumEntries(baEntries)
+            strConexiones = FromLPWSTR2String(baEntries, 1024)
         Catch ex As Exception
-            objError.Publish(ex, strMesage)
+            objError.Publish(ex, strModule)
         End Try
         Return objError
     End Function
@@ -710,9 +710,9 @@ Public Class CRASCom
         Dim strModule As String = "CRASConn:GetDevices"
 
         Try
-            Dim bconect(1024) As Byte
-            Call IntersoftAPI.InterRAS.EnumDev(bconect)
-            strDevices = FromLPWSTR2String(bconect, 1024)
+            Dim baDevices(1024) As Byte
+            Call IntersoftAPI.InterRAS.EnumDev(baDevices)
+            strDevices = FromLPWSTR2String(baDevices, 1024)
         Catch ex As Exception
             objError.Publish(ex, strModule)
         End Try
@@ -743,16 +743,16 @@ Public Class CRASCom
     ''' </summary>
     Private Shared Function FromLPWSTR2String(ByVal cadena() As Byte, ByVal Tamano As Integer) As String
         Dim temp As String = ""
-        Dim caracter_ansi As String
-        Dim bytes As String = System.Text.Encoding.Unicode.GetString(cadena, 0, Tamano)
+        Dim caracter As String
+        Dim texto As String = System.Text.Encoding.Unicode.GetString(cadena, 0, Tamano)
         Dim i As Integer
-        For i = 0 To bytes.Length - 1
-            caracter_ansi = bytes.Substring(i, 1)
+        For i = 0 To texto.Length - 1
+            caracter = texto.Substring(i, 1)
             ' The first NUL ends the string, so anything after it in the buffer is ignored.
-            If Asc(caracter_ansi) = 0 Then
+            If Asc(caracter) = 0 Then
                 Return temp
             Else
-                temp = temp & bytes.Substring(i, 1)
+                temp = temp & texto.Substring(i, 1)
             End If
         Next
         Return temp

@@ -6,7 +6,7 @@ Imports System.Text
 Namespace Intersoft.Net.FTP
 
 	''' <summary>
-	''' Clase que representa la Interfaz de usuario del Wrapper de Comunicaciones
+	''' Conexión de datos del FTP: recibe listados y ficheros y envía ficheros
 	''' </summary>
 	Public Class DataConnection
 		Inherits SocketConnection
@@ -26,7 +26,7 @@ Namespace Intersoft.Net.FTP
 		''' <summary>
 		''' Open a connection in ACTIVE mode
 		''' </summary>
-		''' <returns>0 si no ha habido error</returns>
+		''' <returns>Un SocketError vacío si no ha habido error</returns>
 		Public Overloads Function Connect() As SocketError
 			Dim Err As SocketError = New SocketError
 
@@ -35,7 +35,7 @@ Namespace Intersoft.Net.FTP
 				Dim ipAddress As IPAddress = Dns.Resolve(m_strHost).AddressList(0)
 				MyBase.m_clientSocket.Bind(New IPEndPoint(ipAddress, 0))   'Escuchamos el en primer puerto disponible
 				m_iPort = DirectCast(m_clientSocket.LocalEndPoint, IPEndPoint).Port
-				MyBase.m_clientSocket.Listen(0) 'Escuchamos en el puerto asignado por el sistema (0 = first available port)
+				MyBase.m_clientSocket.Listen(0) 'Escuchamos en el puerto asignado por el sistema
 				m_bPassive = False
 			Catch ex As Exception
 				Err.Publish(ex, Nothing)
@@ -47,7 +47,7 @@ Namespace Intersoft.Net.FTP
 		''' <summary>
 		''' Open a connection in PASSIVE mode
 		''' </summary>
-		''' <returns>True si no ha habido error; en caso contrario, un Msg de Error</returns>
+		''' <returns>Un SocketError vacío si no ha habido error</returns>
 		Public Overloads Function Connect(ByVal strHost As String, ByVal iPort As Integer) As SocketError
 			Dim Err As SocketError = New SocketError
 
@@ -90,9 +90,6 @@ Namespace Intersoft.Net.FTP
 
 				SourceStream = New System.IO.FileStream(PathName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
-				Dim Length As Long = SourceStream.Length
-				Dim TotFBytesRead As Long = 0
-
 				' Create a 4K buffer.  4K is simply something I invented.
 				Dim Buffer(BlockSize) As Byte
 
@@ -109,8 +106,6 @@ Namespace Intersoft.Net.FTP
 						BytesRead = m_clientSocket.Send(Buffer, BytesRead, 0)
 						' If we didn't get anything, you're done.
 					End If
-
-					TotFBytesRead += BytesRead
 				Loop While BytesRead > 0
 			Catch ex As Exception
 				Err.Publish(ex, Nothing)
@@ -196,7 +191,6 @@ Namespace Intersoft.Net.FTP
 				End If
 
 				Dim buff(BlockSize) As Byte
-				Dim iTotBytesRead As Integer
 				Dim DataBuff As String = ""
 
 				'Loop until we received empty byte(s) - The last packet will always contain 0 bytes
@@ -210,7 +204,6 @@ Namespace Intersoft.Net.FTP
 						' each byte as one character, so a name goes back to the server as the same bytes.
 						DataBuff &= Encoding.GetEncoding("iso-8859-1").GetString(buff, 0, BytesRead)
 					End If
-					iTotBytesRead += BytesRead
 				Loop While BytesRead > 0
 
 				Err = ParseDirList(DataBuff, objItems, CurrentFTPDir)
@@ -233,7 +226,7 @@ Namespace Intersoft.Net.FTP
 
 			Dim i As Integer
 			Dim lTotItems As Integer
-			Dim tmp() As String
+			Dim strDateParts() As String
 
 			If DirList.Length = 0 Then
 				Return Err
@@ -242,7 +235,7 @@ Namespace Intersoft.Net.FTP
 			Try
 				' Lines are split on LF only. The Trim on each line removes the CR of CRLF
 				' listings.
-				Dim strLines() As String = DirList.Split(Convert.ToChar(10))
+				Dim strLines() As String = DirList.Split(ControlChars.Lf)
 				Dim strTokens() As String
 
 				' Loop through each lines...
@@ -261,16 +254,6 @@ Namespace Intersoft.Net.FTP
 						strTokens(8) = String.Join(" ", strTokens, 8, (strTokens.Length - 8))
 						ReDim Preserve strTokens(8)
 					End If
-
-					' Example of DIR (a file)
-					' 29 May 2001 - 03:22:00 PM     7,525 7000.zip
-					' strTokens(0)                            '29 May 2001 - 03:22:00 PM
-					' strTokens(1)                            '7,525
-					' strTokens(2)                            '7000.zip
-
-					' Example of DIR (a folder)
-					' stackphp.4.2.1.pre3.zip              This is a file inside the folder listing
-					' 29 May 2001                <DIR>    This is the folder in a listing
 
 					If (strTokens.Length = 9) Then
 						'FILE
@@ -307,10 +290,10 @@ Namespace Intersoft.Net.FTP
 						' For 4 tokens: MM-DD-YY date, hh:mm time with an AM/PM suffix, "<DIR>" or
 						' size, and name. Lines with any other token count, such as totals or
 						' blank lines, are skipped.
-						tmp = strTokens(0).Split("-"c)
+						strDateParts = strTokens(0).Split("-"c)
 
 						' Get a four-digit year from a date like this: 05-24-80 (1980) or 05-24-1980
-						strDate = Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Int32.Parse(tmp(2))).ToString
+						strDate = Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Int32.Parse(strDateParts(2))).ToString
 						' Example: 1999/05/14 09:23PM
 						Dim strTime() As String
 
@@ -321,7 +304,7 @@ Namespace Intersoft.Net.FTP
 						If strTokens(1).ToUpper.EndsWith("AM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12).ToString
 						If strTokens(1).ToUpper.EndsWith("PM") Then strTime(0) = (Int32.Parse(strTime(0)) Mod 12 + 12).ToString
 
-						Dim d As New DateTime(Int32.Parse(strDate), Int32.Parse(tmp(0)), Int32.Parse(tmp(1)), Int32.Parse(strTime(0)), Int32.Parse(strTime(1)), 0)
+						Dim d As New DateTime(Int32.Parse(strDate), Int32.Parse(strDateParts(0)), Int32.Parse(strDateParts(1)), Int32.Parse(strTime(0)), Int32.Parse(strTime(1)), 0)
 						' Add to collection...
 						If (strTokens(2).ToUpper = "<DIR>") Then
 							objItems(lTotItems) = New FTPFile(strTokens(3), 0, strTokens(2), "", "", d, True, CurrentFTPDirectory)

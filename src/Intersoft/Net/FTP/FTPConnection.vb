@@ -48,8 +48,7 @@ Public Class FTPConnection
         m_thrFTP.Start()
     End Sub
     Protected Sub ConnectWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.Connect(m_strUserName, m_strPassword)
+        Dim objError As SocketError = Me.Connect(m_strUserName, m_strPassword)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -97,8 +96,7 @@ Public Class FTPConnection
         m_thrFTP.Start()
     End Sub
     Protected Sub DisconnectWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.Disconnect()
+        Dim objError As SocketError = Me.Disconnect()
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -106,15 +104,13 @@ Public Class FTPConnection
         End If
     End Sub
     Public Function Disconnect() As SocketError
-        Dim objError As New SocketError
         If m_objDataConn IsNot Nothing Then
             m_objDataConn.Dispose()
             m_objDataConn = Nothing
         End If
         Me.SendCommand("QUIT")
         Me.WaitForOKResponse("Al terminar sesion")
-        objError = MyBase.Disconnect()
-        Return objError
+        Return MyBase.Disconnect()
     End Function
 
     Public Sub UploadFileWithEvent(ByRef localFile As String, ByVal remoteFile As String)
@@ -125,8 +121,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub UploadFileWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.UploadFile(Me.m_strLocalFile, Me.m_strRemoteFile)
+        Dim objError As SocketError = Me.UploadFile(Me.m_strLocalFile, Me.m_strRemoteFile)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -213,8 +208,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub DownloadFileWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.DownloadFile(Me.m_strRemoteFile, Me.m_strLocalFile)
+        Dim objError As SocketError = Me.DownloadFile(Me.m_strRemoteFile, Me.m_strLocalFile)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -286,9 +280,8 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub GetDirFilesWithEvent_Thread()
-        Dim objError As New SocketError
         Dim objItems() As FTPFile
-        objError = Me.GetDirFiles(Me.m_strCurDir, objItems)
+        Dim objError As SocketError = Me.GetDirFiles(Me.m_strCurDir, objItems)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -359,9 +352,8 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub GetCurrentDirWithEvent_Thread()
-        Dim objError As New SocketError
         Dim CurDir As String
-        objError = Me.GetCurrentDir(CurDir)
+        Dim objError As SocketError = Me.GetCurrentDir(CurDir)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -404,7 +396,6 @@ Public Class FTPConnection
                     End If
                 End If
             Next
-            Exit Try
         Catch ex As Exception
             objError.Publish(ex)
         End Try
@@ -418,8 +409,7 @@ Public Class FTPConnection
         Me.m_thrFTP.Start()
     End Sub
     Protected Sub SetCurrentDirWithEvent_Thread()
-        Dim objError As New SocketError
-        objError = Me.SetCurrentDir(Me.m_strCurDir)
+        Dim objError As SocketError = Me.SetCurrentDir(Me.m_strCurDir)
         If objError.IsError Then
             RaiseEvent FTPError(objError)
         Else
@@ -491,12 +481,11 @@ Public Class FTPConnection
 
     Protected Overridable Function SendCommand(ByVal Command As String) As SocketError
         Dim objError As New SocketError
-        Dim strTemp As String = ""
         Try
-            Dim arrSend(1024) As Byte
+            Dim arrSend() As Byte
             Dim iBytesSent As Integer
             RaiseEvent Debug(0, Command)
-            arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & Convert.ToChar(13) & Convert.ToChar(10)) 'Los nombres, con los mismos bytes del listado
+            arrSend = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Command & vbCrLf) 'Los nombres, con los mismos bytes del listado
             Dim iTotalSent As Integer = 0
             Do 'Enviamos el comando
                 objError = Me.SendToSocket(arrSend, iBytesSent)
@@ -537,14 +526,14 @@ Public Class FTPConnection
         Try
             Dim arrbReceived(1024) As Byte
             Dim iBytesReceived As Integer
-            Dim strSend As String
+            Dim strReceived As String
             Me.WaitTime = m_iRXTimeOut
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strSend = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
-            strSend = strSend.Trim
-            RaiseEvent Debug(1, strSend)
-            If strSend.Substring(0, 1) = "4" Or strSend.Substring(0, 1) = "5" Then
+            strReceived = System.Text.Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            strReceived = strReceived.Trim
+            RaiseEvent Debug(1, strReceived)
+            If strReceived.Substring(0, 1) = "4" Or strReceived.Substring(0, 1) = "5" Then
                 Throw New System.Exception("Imposible acceder al servidor FTP")
             End If
             Return objError
@@ -559,26 +548,26 @@ Public Class FTPConnection
         Try
             Dim arrbReceived(1024) As Byte
             Dim iBytesReceived As Integer
-            Dim strSend As String
+            Dim strReceived As String
             objError = Me.ReceiveFromSocket(arrbReceived, iBytesReceived)
             If objError.IsError Then Return objError
-            strSend = System.Text.UTF7Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
-            RaiseEvent Debug(1, strSend)
+            strReceived = System.Text.Encoding.ASCII.GetString(arrbReceived, 0, iBytesReceived)
+            RaiseEvent Debug(1, strReceived)
             Dim i As Integer
-            Dim strTemp() As String = strSend.Split(Convert.ToChar(10))
+            Dim strLines() As String = strReceived.Split(ControlChars.Lf)
             Dim iNumLines As Integer = 0
-            For Each strSend In strTemp
-                strSend = strSend.Trim
-                If strSend <> "" AndAlso strSend.Length > 0 Then
+            For Each strReceived In strLines
+                strReceived = strReceived.Trim
+                If strReceived <> "" AndAlso strReceived.Length > 0 Then
                     iNumLines = iNumLines + 1
                 End If
             Next
             ReDim objResp(0 To iNumLines - 1)
             i = 0
-            For Each strSend In strTemp
-                strSend = strSend.Trim
-                If strSend <> "" AndAlso strSend.Length > 0 Then
-                    objResp(i) = New FTPResponse(strSend)
+            For Each strReceived In strLines
+                strReceived = strReceived.Trim
+                If strReceived <> "" AndAlso strReceived.Length > 0 Then
+                    objResp(i) = New FTPResponse(strReceived)
                     i = i + 1
                 End If
             Next
@@ -597,21 +586,21 @@ Public Class FTPConnection
         Next
         Return Me.WaitForOKResponse(cadError)
     End Function
-    Protected Function IsResponseOK(ByVal objResp() As FTPResponse, ByRef objError As FTPResponse) As Boolean
+    Protected Function IsResponseOK(ByVal objResp() As FTPResponse, ByRef objFTPError As FTPResponse) As Boolean
         Try
             If objResp IsNot Nothing Then
                 Dim objResp2 As FTPResponse
                 For Each objResp2 In objResp
                     If Len(objResp2.Codigo) > 0 Then
                         If objResp2.IsError = True Then
-                            objError = objResp2
+                            objFTPError = objResp2
                             Return False
                         End If
                     End If
                 Next
                 Return True
             Else
-                objError = Nothing
+                objFTPError = Nothing
                 Return False
             End If
         Catch ex As Exception
@@ -676,7 +665,7 @@ Public Class FTPConnection
                     strTemp = strTemp.Substring(iPos + 1, iPos2 - iPos - 1)
                     Dim i As Integer
                     For i = 0 To strTemp.Length - 1
-                        If Not Char.IsDigit(CType(strTemp.Substring(i, 1), Char)) Then
+                        If Not Char.IsDigit(strTemp.Chars(i)) Then
                             Exit For
                         End If
                     Next
