@@ -9,7 +9,7 @@ Imports PocketPC.Intersoft.Net.FTP
 Imports PocketPC.Intersoft.Preventa.FTP
 
 ''' <summary>
-''' The transfer with the central (issue E): Comunicacion.TransferirArchivos and the transfer
+''' The transfer with the central: Comunicacion.TransferirArchivos and the transfer
 ''' screen against vsftpd on 127.0.0.1:2121. Company "01", agent "7": remote names carry "007".
 ''' </summary>
 <Collection("Global")>
